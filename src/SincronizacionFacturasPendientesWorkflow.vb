@@ -1,0 +1,133 @@
+Imports System.Collections
+Imports System.Data
+Imports System.Data.Common
+Imports System.Data.SqlClient
+Imports MySqlConnector
+
+''' <summary>
+''' SELECT * desde la vista en SQL Server;
+''' carga masiva en MariaDB en la tabla TablaMariaDestino.
+''' </summary>
+Public NotInheritable Class SincronizacionFacturasPendientesWorkflow
+
+    Private Const SqlVistaOrigen As String = "SELECT * FROM dbo.vw_FacturasPendientesAprobarPorDpto_Facturacion"
+    ''' <summary> Tabla destino para metabase.</summary>
+    Public Const TablaMariaDestino As String = "lanrato.vw_FacturasPendientesAprobarPorDpto_Facturacion"
+    ''' <summary>
+    ''' 300000 ms = 5 × 60 × 1000, which is five minutes.
+    ''' </summary>
+    Private Const IntervaloSincronizacionMs As Integer = 300000
+
+    Private Sub New()
+    End Sub
+
+    ''' <summary>Período recurrente del timer de sincronización en Sistema (5 minutos).</summary>
+    Public Shared ReadOnly Property IntervaloTimerMs As Integer
+        Get
+            Return IntervaloSincronizacionMs
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Importa todas las filas de la vista desde SQL Server y las bulk-inserta en MariaDB.
+    ''' </summary>
+    ''' <returns>Mensaje de error o Nothing si terminó OK.</returns>
+    Public Shared Function Ejecutar(authId As String, permisos As ArrayList) As String
+        ' Only environment 0 synchronises. For any other value this returns Nothing, the same
+        ' result as a successful run.
+        If Entorno_form.entorno <> 0 Then
+            Return Nothing
+        Else
+
+            ' The whole view is read into memory before MariaDB is touched. If the read fails,
+            ' the destination table keeps its previous contents.
+            Dim dataSql As New DataTable()
+
+            Try
+                Using con As New Conexion_cuentacliente_sql()
+                    con.Abrir()
+                    Using adaptador As New SqlDataAdapter(SqlVistaOrigen, con.conexion_sql)
+                        adaptador.SelectCommand.CommandTimeout = 0
+                        adaptador.Fill(dataSql)
+                    End Using
+                End Using
+            Catch ex As Exception
+                RegistrarLog(authId, permisos, "SQL Server CuentaCliente: " & SqlVistaOrigen, ex)
+                Return ex.Message
+            End Try
+            Dim conDestino As Conexion = Nothing
+            Try
+                conDestino = New Conexion(1)
+                If Not conDestino.isOpen() Then
+                    conDestino.abrirConexion()
+                End If
+                ' The delete and the bulk insert share one transaction, so the table changes
+                ' from old rows to new rows in a single commit, and a failure undoes the
+                ' delete.
+                conDestino.mytrans = conDestino.conexion.BeginTransaction()
+                Using cmdDel As New MySqlConnector.MySqlCommand("DELETE FROM " & CualificarTablaMaria(TablaMariaDestino), conDestino.conexion, conDestino.mytrans)
+                    cmdDel.CommandTimeout = 0
+                    cmdDel.ExecuteNonQuery()
+                End Using
+                ' When the view is empty, the delete is still committed and the table ends up
+                ' empty.
+                If dataSql.Rows.Count > 0 Then
+                    Dim bulk As New MySqlConnector.MySqlBulkCopy(conDestino.conexion, conDestino.mytrans) With {
+                        .DestinationTableName = TablaMariaDestino
+                    }
+                    bulk.WriteToServer(dataSql)
+                End If
+                conDestino.mytrans.Commit()
+                conDestino.mytrans.Dispose()
+                conDestino.mytrans = Nothing
+            Catch ex As Exception
+                ' mytrans is Nothing if the failure came before BeginTransaction or after the
+                ' commit cleared it. In that case there is nothing to roll back.
+                If conDestino IsNot Nothing AndAlso conDestino.mytrans IsNot Nothing Then
+                    Try
+                        conDestino.mytrans.Rollback()
+                    Finally
+                        conDestino.mytrans.Dispose()
+                        conDestino.mytrans = Nothing
+                    End Try
+                End If
+                RegistrarLog(authId, permisos, "MariaDB sync " & TablaMariaDestino, ex)
+                Return ex.Message
+            Finally
+                ' The connection is closed on success and on every error path.
+                If conDestino IsNot Nothing Then
+                    conDestino.cerrarConexion()
+                End If
+            End Try
+            Return Nothing
+        End If
+    End Function
+
+    ''' <summary>
+    ''' "lanrato.vw_X" becomes "`lanrato`.`vw_X`". Backticks are stripped before splitting. Names
+    ''' without exactly one dot are wrapped whole, as given.
+    ''' </summary>
+    Private Shared Function CualificarTablaMaria(calificado As String) As String
+        Dim p = calificado.Replace("`", "").Split("."c)
+        If p.Length = 2 Then
+            Return "`" & p(0) & "`.`" & p(1) & "`"
+        End If
+        Return "`" & calificado & "`"
+    End Function
+
+    ''' <summary>
+    ''' Logging errors are swallowed, so the caller still receives the original message.
+    ''' Backslashes are doubled and single quotes become double quotes before being placed in
+    ''' the SQL text.
+    ''' </summary>
+    Private Shared Sub RegistrarLog(authId As String, permisos As ArrayList, contexto As String, ex As Exception)
+        Try
+            Dim consultasLog As New Consultas(permisos, authId)
+            consultasLog.ejecutar_insert("INSERT INTO cptcn_log (descripcion, ex, e_crear, f_crear) VALUES ('" &
+                                         contexto.Replace("\", "\\").Replace("'", """") & "', '" &
+                                         ex.Message.Replace("\", "\\").Replace("'", """") & "', " & authId & ", Now())")
+        Catch
+        End Try
+    End Sub
+
+End Class
