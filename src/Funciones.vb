@@ -879,7 +879,7 @@ WHERE u.f_eliminar IS NULL AND u.id_cuenta_mail_solvirel = " + CStr(id_cuenta_ma
             letra.Add(Mid(texto, i, 1))
         Next
 
-        For Each str In letra
+        For Each str As String In letra
             For Each str_replace In caracteres_especiales
                 If str = str_replace Then
                     texto = Regex.Replace(texto, Regex.Escape(str), "_")
