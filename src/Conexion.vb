@@ -14,7 +14,7 @@ Public Class Conexion
         Me.entorno = New Entorno_form
         If Entorno_form.entorno = 1 Then
             conexion = New MySqlConnector.MySqlConnection With {
-                .ConnectionString = "server=203.0.113.10;port=43306;database=intranet;user id=usuario_app;password=<PASSWORD>;SslMode = none;UseCompression=True;Allow User Variables=True;AllowLoadLocalInfile=True"
+                .ConnectionString = My.Settings.Conexion_intranet_preproduccion
             }
             db = "Preproduccion"
         Else
@@ -22,7 +22,7 @@ Public Class Conexion
             Select Case id
                 Case 1
                     conexion = New MySqlConnector.MySqlConnection With {
-                        .ConnectionString = "server=203.0.113.10;port=23306;database=intranet;user id=usuario_app;password=<PASSWORD>;SslMode = none;UseCompression=True;Allow User Variables=True;AllowLoadLocalInfile=True"
+                        .ConnectionString = My.Settings.Conexion_intranet
                     }
                     db = "Produccion"
                 Case 2

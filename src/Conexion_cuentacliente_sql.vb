@@ -10,7 +10,7 @@ Public Class Conexion_cuentacliente_sql
     End Property
 
     Public Sub New()
-        Dim cs = "Server=srv-sql.example;Database=CuentaCliente_19593;User ID=importador;Password=<PASSWORD>;TrustServerCertificate=True;"
+        Dim cs = My.Settings.Conexion_cuentacliente_sql
         _conexion_sql = New SqlConnection(cs)
     End Sub
 

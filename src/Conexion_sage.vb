@@ -14,7 +14,7 @@ Public Class Conexion_sage
     End Property
 
     Public Sub New()
-        Dim cs = "Server=192.168.10.20;Database=Logic;User ID=importador;Password=<PASSWORD>;TrustServerCertificate=True;"
+        Dim cs = My.Settings.Conexion_sage
         _conexion_sage = New SqlConnection(cs)
         db = "Logic"
     End Sub

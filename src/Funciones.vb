@@ -689,7 +689,7 @@ WHERE u.f_eliminar IS NULL AND u.id_cuenta_mail_solvirel = " + CStr(id_cuenta_ma
     Function enviar(cuenta_mail As String, pass As String, asunto As String, para As String, concopia As List(Of String), adjuntos As List(Of String), texto As String, dt As DataTable, body As Integer) As Long
         Dim enviado As Long = 0
         Try
-            Dim smtp = New SmtpClient("mail.solvirel-e.com", 587)
+            Dim smtp = New SmtpClient(My.Settings.Servidor_SMTP, 587)
             Dim email As New MailMessage
             If para.Contains(";") = True Then
                 Dim para_por_punto_y_coma() = para.Split(";")

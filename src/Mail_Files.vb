@@ -95,7 +95,7 @@ Public Class Mail_Files
         Dim client As New OpenPop.Pop3.Pop3Client
 
 
-        client.Connect("mail.empresa.example", 995, True)
+        client.Connect(My.Settings.Servidor_POP3, 995, True)
         client.Authenticate(cuenta_mail, pass)
 
         Dim ruta_previsualizar_importados As String = Me.ruta_destino_ficheros & "_IMPORTADOS_PREVIAMENTE_" & "\"
@@ -329,7 +329,7 @@ Public Class Mail_Files
         Dim client As New OpenPop.Pop3.Pop3Client
 
 
-        client.Connect("mail.empresa.example", 995, True)
+        client.Connect(My.Settings.Servidor_POP3, 995, True)
         client.Authenticate(cuenta_mail, pass)
 
         Dim ruta_previsualizar_importados As String = Me.ruta_destino_ficheros & "_IMPORTADOS_PREVIAMENTE_" & "\"
@@ -799,7 +799,7 @@ Public Class Mail_Files
         Dim client As New OpenPop.Pop3.Pop3Client
 
 
-        client.Connect("mail.empresa.example", 995, True)
+        client.Connect(My.Settings.Servidor_POP3, 995, True)
         client.Authenticate(cuenta_mail, pass)
 
         Dim last As Int32 = client.GetMessageCount

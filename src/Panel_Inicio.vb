@@ -29,7 +29,7 @@ Public Class Panel_Inicio
     Private Sub btn_autenticar_Click(sender As Object, e As EventArgs) Handles btn_autenticar.Click
         ' In VB an empty string equals Nothing, so both fields must be non-empty.
         If email.Text <> Nothing And password.Text <> Nothing Then
-            If auth.autenticarUsuarioLDAP("LDAPS://", "mail.empresa.example:636", email.Text, password.Text) Then
+            If auth.autenticarUsuarioLDAP("LDAPS://", My.Settings.Servidor_LDAP, email.Text, password.Text) Then
 
                 'Recuperación de permisos del usuaio
                 recuperar_permisos()

@@ -38,6 +38,61 @@ Namespace My
                 Me("StrUser") = Value
             End Set
         End Property
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("server=203.0.113.10;port=23306;database=intranet;user id=usuario_app;password=<PASSWORD>;SslMode = none;UseCompression=True;Allow User Variables=True;AllowLoadLocalInfile=True")>
+        Public ReadOnly Property Conexion_intranet() As String
+            Get
+                Return CType(Me("Conexion_intranet"), String)
+            End Get
+        End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("server=203.0.113.10;port=43306;database=intranet;user id=usuario_app;password=<PASSWORD>;SslMode = none;UseCompression=True;Allow User Variables=True;AllowLoadLocalInfile=True")>
+        Public ReadOnly Property Conexion_intranet_preproduccion() As String
+            Get
+                Return CType(Me("Conexion_intranet_preproduccion"), String)
+            End Get
+        End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("Server=192.168.10.20;Database=Logic;User ID=importador;Password=<PASSWORD>;TrustServerCertificate=True;")>
+        Public ReadOnly Property Conexion_sage() As String
+            Get
+                Return CType(Me("Conexion_sage"), String)
+            End Get
+        End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("Server=srv-sql.example;Database=CuentaCliente_19593;User ID=importador;Password=<PASSWORD>;TrustServerCertificate=True;")>
+        Public ReadOnly Property Conexion_cuentacliente_sql() As String
+            Get
+                Return CType(Me("Conexion_cuentacliente_sql"), String)
+            End Get
+        End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("mail.empresa.example:636")>
+        Public ReadOnly Property Servidor_LDAP() As String
+            Get
+                Return CType(Me("Servidor_LDAP"), String)
+            End Get
+        End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("mail.empresa.example")>
+        Public ReadOnly Property Servidor_POP3() As String
+            Get
+                Return CType(Me("Servidor_POP3"), String)
+            End Get
+        End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("mail.solvirel-e.com")>
+        Public ReadOnly Property Servidor_SMTP() As String
+            Get
+                Return CType(Me("Servidor_SMTP"), String)
+            End Get
+        End Property
     End Class
 End Namespace
 

@@ -1,0 +1,36 @@
+-- Demo data for the stand-in environment: a handful of rows each. INSERT IGNORE keeps what an
+-- earlier run left. The database users of the settings in src/app.config come first.
+CREATE USER IF NOT EXISTS 'usuario_app'@'%' IDENTIFIED BY 'usuario_app_demo';
+CREATE USER IF NOT EXISTS 'usuario_app_pre'@'%' IDENTIFIED BY 'usuario_app_demo';
+GRANT ALL PRIVILEGES ON intranet.* TO 'usuario_app'@'%', 'usuario_app_pre'@'%';
+GRANT ALL PRIVILEGES ON lanrato.* TO 'usuario_app'@'%', 'usuario_app_pre'@'%';
+GRANT ALL PRIVILEGES ON murano.* TO 'usuario_app'@'%', 'usuario_app_pre'@'%';
+FLUSH PRIVILEGES;
+
+USE intranet;
+
+-- usuario.admin holds every slug (some directly, the rest through a role); usuario.sinacceso
+-- lacks acceso_bralaTro.
+INSERT IGNORE INTO empleados (cod_empleado, email) VALUES
+  (1001, 'usuario.admin@empresa.example'),
+  (1002, 'usuario.sinacceso@empresa.example');
+INSERT IGNORE INTO permissions (id, slug) VALUES
+  (1, 'acceso_bralaTro'), (2, 'cambiar_pass'), (3, 'acceso_devolucion_facturas'),
+  (4, 'acceso_pagares'), (5, 'acceso_estado_facturas'), (6, 'acceso_casar_facturas');
+INSERT IGNORE INTO permission_user (user_id, permission_id) VALUES (1001, 1), (1001, 2), (1002, 5);
+INSERT IGNORE INTO permission_role (role_id, permission_id) VALUES (10, 3), (10, 4), (10, 5), (10, 6);
+INSERT IGNORE INTO role_user (user_id, role_id) VALUES (1001, 10);
+
+-- The invoice mailbox and its folders (made by stubs/start.sh).
+INSERT IGNORE INTO lanrato_configuracion (id_cuenta_mail_solvirel, cuenta_mail_solvirel, ruta_destino_ficheros, ruta_previsualizar, ruta_ficheros_historicos) VALUES
+  (1, 'facturas@empresa.example', '\\srv\\bralatro\\facturas\\yyyy\\', '\\srv\\bralatro\\previsualizar\\', '\\srv\\bralatro\\historicos\\');
+INSERT IGNORE INTO lanrato_password (id_password, password, id_cuenta_mail_solvirel, e_crear, f_crear) VALUES
+  (1, 'FacturasDemo2026', 1, 1001, '2026-01-01 09:00:00');
+
+INSERT IGNORE INTO lanrato_proveedores (id_proveedor, cif, nombre, e_mail, is_habitual, e_crear, f_crear) VALUES
+  (1, 'B11111111', 'SUMINISTROS NORTE SL', 'facturacion@norte.example', 1, 1001, '2026-01-01 09:00:00'),
+  (2, 'B22222222', 'TRANSPORTES SUR SA', 'admin@sur.example', 0, 1001, '2026-01-01 09:00:00'),
+  (3, 'B33333333', 'PAPELERIA ESTE SL', 'pedidos@este.example', 0, 1001, '2026-01-01 09:00:00');
+
+INSERT IGNORE INTO asuntos_odoo (cod_asunto, nombre_asunto) VALUES
+  ('PRY001', 'Mantenimiento oficinas'), ('PRY002', 'Obra nave central');
