@@ -1,13 +1,17 @@
 #!/usr/bin/env bash
 # Start script of the stand-in environment (run as root; safe to run again): installs the Debian
-# packages it needs when they are missing, starts MariaDB on 127.0.0.1 with the program's schema
-# and the demo data, and makes the demo folders. The servers are left running.
+# packages it needs when they are missing, makes a self-signed certificate for localhost that the
+# system (and so Mono) trusts, starts MariaDB on 127.0.0.1 with the program's schema and the demo
+# data, and slapd (the sign-in directory), and makes the demo folders. The servers are left
+# running.
 set -euo pipefail
 HERE="$(cd "$(dirname "$0")" && pwd)"
 ROOT="$(dirname "$HERE")"
 export DEBIAN_FRONTEND=noninteractive
 
-paquetes=(mono-complete xvfb xauth ca-certificates-mono mariadb-server)
+paquetes=(mono-complete xvfb xauth ca-certificates-mono openssl mariadb-server slapd ldap-utils)
+# slapd from Debian is set up by this script, not by the package.
+echo "slapd slapd/no_configuration boolean true" | debconf-set-selections
 faltan=()
 for p in "${paquetes[@]}"; do
   dpkg -s "$p" >/dev/null 2>&1 || faltan+=("$p")
@@ -15,6 +19,18 @@ done
 if [ ${#faltan[@]} -gt 0 ]; then
   apt-get update -qq
   apt-get install -y -qq "${faltan[@]}" >/dev/null
+fi
+
+# The certificate for localhost, trusted by the system; ca-certificates-mono passes it on to Mono.
+mkdir -p /etc/bralatro
+if [ ! -f /etc/bralatro/localhost.crt ]; then
+  openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=localhost" \
+    -addext "subjectAltName=DNS:localhost,IP:127.0.0.1" \
+    -keyout /etc/bralatro/localhost.key -out /etc/bralatro/localhost.crt 2>/dev/null
+fi
+if ! cmp -s /etc/bralatro/localhost.crt /usr/local/share/ca-certificates/bralatro-localhost.crt; then
+  cp /etc/bralatro/localhost.crt /usr/local/share/ca-certificates/bralatro-localhost.crt
+  update-ca-certificates >/dev/null 2>&1
 fi
 
 # MariaDB: loopback only, LOAD DATA LOCAL on (MySqlBulkCopy).
@@ -31,6 +47,16 @@ fi
 mariadb < "$ROOT/src/Database/intranet.sql"
 mariadb < "$HERE/db/otros_sistemas.sql"
 mariadb < "$HERE/db/demo.sql"
+
+# slapd: ldaps on 636 and StartTLS on 389, on 127.0.0.1, with the demo people.
+if ! ldapsearch -x -H ldap://127.0.0.1:389/ -b "" -s base >/dev/null 2>&1; then
+  if [ ! -f /var/lib/bralatro-ldap/data/data.mdb ]; then
+    mkdir -p /var/lib/bralatro-ldap/data
+    slapadd -f "$HERE/ldap/slapd.conf" -l "$HERE/ldap/demo.ldif" >/dev/null 2>&1
+  fi
+  slapd -f "$HERE/ldap/slapd.conf" -h "ldap://127.0.0.1:389/ ldaps://127.0.0.1:636/"
+  for _ in $(seq 30); do ldapsearch -x -H ldap://127.0.0.1:389/ -b "" -s base >/dev/null 2>&1 && break; sleep 1; done
+fi
 
 # Demo folders named by lanrato_configuracion (MONO_IOMAP=all maps the backslashes).
 mkdir -p /srv/bralatro/previsualizar /srv/bralatro/historicos "/srv/bralatro/facturas/$(date +%Y)"

@@ -3,18 +3,53 @@ Imports MySqlConnector
 
 ''' <summary>
 ''' Base of the tests that reach the servers of stubs/start.sh. Mono's settings provider reads the
-''' entry assembly's .config, and a test domain has none, so the program's application settings
-''' are loaded here from this test assembly's copy of src/app.config.
+''' entry assembly's .config, and a test domain has none: the program's settings are served here
+''' from this test assembly's copy of src/app.config, and what the program saves is kept in memory.
 ''' </summary>
 Public MustInherit Class ConServidores
     Shared Sub New()
-        Dim ajustes = GetType(BralaTro.Conexion).Assembly.GetType("BralaTro.My.MySettings")
-        Dim porDefecto = CType(ajustes.GetProperty("Default").GetValue(Nothing), SettingsBase)
-        Dim seccion = CType(ConfigurationManager.GetSection("applicationSettings/BralaTro.My.MySettings"), ClientSettingsSection)
-        For Each ajuste As SettingElement In seccion.Settings
-            porDefecto(ajuste.Name) = ajuste.Value.ValueXml.InnerText
+        Dim proveedor As New AjustesDePrueba
+        proveedor.Initialize("AjustesDePrueba", Nothing)
+        Dim ajustes = BralaTro.My.MySettings.Default
+        ajustes.Providers.Add(proveedor)
+        For Each p As SettingsProperty In ajustes.Properties
+            p.Provider = proveedor
         Next
+        ajustes.Reload()
     End Sub
+
+    Private Class AjustesDePrueba
+        Inherits SettingsProvider
+
+        Private ReadOnly guardados As New Dictionary(Of String, Object)
+        Public Overrides Property ApplicationName As String = "BralaTro"
+
+        Public Overrides Function GetPropertyValues(context As SettingsContext, collection As SettingsPropertyCollection) As SettingsPropertyValueCollection
+            Dim valores As New SettingsPropertyValueCollection
+            Dim seccion = CType(ConfigurationManager.GetSection("applicationSettings/BralaTro.My.MySettings"), ClientSettingsSection)
+            For Each p As SettingsProperty In collection
+                Dim valor As New SettingsPropertyValue(p)
+                Dim elemento = seccion.Settings.Get(p.Name)
+                SyncLock guardados
+                    If guardados.ContainsKey(p.Name) Then
+                        valor.PropertyValue = guardados(p.Name)
+                    ElseIf elemento IsNot Nothing Then
+                        valor.SerializedValue = elemento.Value.ValueXml.InnerText
+                    End If
+                End SyncLock
+                valores.Add(valor)
+            Next
+            Return valores
+        End Function
+
+        Public Overrides Sub SetPropertyValues(context As SettingsContext, collection As SettingsPropertyValueCollection)
+            SyncLock guardados
+                For Each valor As SettingsPropertyValue In collection
+                    guardados(valor.Name) = valor.PropertyValue
+                Next
+            End SyncLock
+        End Sub
+    End Class
 End Class
 
 ''' <summary>Reads and cleans the MariaDB rows that a test checks, through the program's own connection.</summary>
