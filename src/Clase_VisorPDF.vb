@@ -55,6 +55,8 @@ Public Class Clase_VisorPDF
             .Verb = "open",
             .WorkingDirectory = If(String.IsNullOrEmpty(carpeta), Environment.CurrentDirectory, carpeta)
         }
+        ' Mono's shell execute does not hand a document on to the desktop's opener: xdg-open does.
+        If Environment.OSVersion.Platform = PlatformID.Unix Then psi = New ProcessStartInfo("xdg-open", """" & rutaFull & """") With {.UseShellExecute = False, .WorkingDirectory = psi.WorkingDirectory}
         Process.Start(psi)
     End Sub
 

@@ -558,7 +558,7 @@ Public Class Formatos_dtg
                 existe_check = True
             End If
         Next
-        If existe_check = True And dgv.Columns(col_index).HeaderText = "importar" Then
+        If existe_check = True AndAlso col_index >= 0 AndAlso dgv.Columns(col_index).HeaderText = "importar" Then
             Dim frm As New Form
             frm = dgv.FindForm()
             Dim dgv_ficheros As New DataGridView

@@ -9,7 +9,8 @@ HERE="$(cd "$(dirname "$0")" && pwd)"
 ROOT="$(dirname "$HERE")"
 export DEBIAN_FRONTEND=noninteractive
 
-paquetes=(mono-complete xvfb xauth ca-certificates-mono openssl mariadb-server slapd ldap-utils)
+paquetes=(mono-complete xvfb xauth ca-certificates-mono openssl mariadb-server slapd ldap-utils
+          dovecot-pop3d xdg-utils mupdf)
 # slapd from Debian is set up by this script, not by the package.
 echo "slapd slapd/no_configuration boolean true" | debconf-set-selections
 faltan=()
@@ -54,9 +55,29 @@ if ! ldapsearch -x -H ldap://127.0.0.1:389/ -b "" -s base >/dev/null 2>&1; then
     mkdir -p /var/lib/bralatro-ldap/data
     slapadd -f "$HERE/ldap/slapd.conf" -l "$HERE/ldap/demo.ldif" >/dev/null 2>&1
   fi
-  slapd -f "$HERE/ldap/slapd.conf" -h "ldap://127.0.0.1:389/ ldaps://127.0.0.1:636/"
+  slapd -f "$HERE/ldap/slapd.conf" -h "ldap://127.0.0.1:389/ ldaps://127.0.0.1:636/" </dev/null >/dev/null 2>&1
   for _ in $(seq 30); do ldapsearch -x -H ldap://127.0.0.1:389/ -b "" -s base >/dev/null 2>&1 && break; sleep 1; done
 fi
+
+# dovecot: pop3s on 995 on 127.0.0.1; the mailbox gets the demo messages once.
+buzon=/var/lib/bralatro-mail/facturas@empresa.example/Maildir
+if [ ! -d "$buzon" ]; then
+  mkdir -p "$buzon/new" "$buzon/cur" "$buzon/tmp"
+  n=0
+  for m in "$HERE"/mail/mensajes/*.eml; do
+    n=$((n + 1)); cp "$m" "$buzon/new/170000000$n.M$n.demo"
+  done
+fi
+cp "$HERE/mail/users" /var/lib/bralatro-mail/users
+chown -R mail:mail /var/lib/bralatro-mail
+if ! doveadm -c "$HERE/mail/dovecot.conf" service status >/dev/null 2>&1; then
+  mkdir -p /run/bralatro-dovecot
+  dovecot -c "$HERE/mail/dovecot.conf" </dev/null >/dev/null 2>&1
+  for _ in $(seq 30); do (exec 3<>/dev/tcp/127.0.0.1/995) 2>/dev/null && break; sleep 1; done
+fi
+
+# The desktop's default viewer for PDF files (Mono's Process.Start hands documents to xdg-open).
+xdg-mime default mupdf.desktop application/pdf
 
 # Demo folders named by lanrato_configuracion (MONO_IOMAP=all maps the backslashes).
 mkdir -p /srv/bralatro/previsualizar /srv/bralatro/historicos "/srv/bralatro/facturas/$(date +%Y)"

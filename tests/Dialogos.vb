@@ -6,11 +6,12 @@ Imports System.Threading
 ''' Runs a test's forms on a fresh thread of their own (the program ends a thread's message loop
 ''' with Application.ExitThread, which would reach the next test), while another thread answers
 ''' each modal message box that opens (MsgBox, MessageBox: found among Application.OpenForms) and
-''' keeps its text.
+''' keeps its text; an InputBox gets the next of Entradas.
 ''' </summary>
 Public Class Dialogos
     Private ReadOnly textos As New List(Of String)
     Public Property Respuesta As DialogResult = DialogResult.OK
+    Public ReadOnly Entradas As New Queue(Of String)
 
     ''' <summary>The texts answered since the last call.</summary>
     Public Function Tomar() As List(Of String)
@@ -43,7 +44,8 @@ Public Class Dialogos
                 While Not Volatile.Read(terminado)
                     Try
                         For Each f In Application.OpenForms.Cast(Of Form)().ToArray()
-                            If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible AndAlso f.Tag Is Nothing Then
+                            If Not f.Visible OrElse f.Tag IsNot Nothing Then Continue For
+                            If f.GetType().Name = "MessageBoxForm" Then
                                 f.Tag = "respondido"
                                 Dim campo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                                 SyncLock d.textos
@@ -51,6 +53,17 @@ Public Class Dialogos
                                 End SyncLock
                                 Dim r = d.Respuesta
                                 f.BeginInvoke(Sub() f.DialogResult = r)
+                            ElseIf f.GetType() Is GetType(Form) AndAlso f.Controls.OfType(Of TextBox)().Any() Then
+                                ' VB's InputBox under Mono: a plain form with a label, a text box and OK.
+                                f.Tag = "respondido"
+                                SyncLock d.textos
+                                    d.textos.Add(f.Controls.OfType(Of Label)().First().Text)
+                                End SyncLock
+                                Dim entrada = If(d.Entradas.Count > 0, d.Entradas.Dequeue(), "")
+                                f.BeginInvoke(Sub()
+                                                  f.Controls.OfType(Of TextBox)().First().Text = entrada
+                                                  f.DialogResult = DialogResult.OK
+                                              End Sub)
                             End If
                         Next
                     Catch ex As InvalidOperationException

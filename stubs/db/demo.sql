@@ -23,7 +23,7 @@ INSERT IGNORE INTO role_user (user_id, role_id) VALUES (1001, 10);
 
 -- The invoice mailbox and its folders (made by stubs/start.sh).
 INSERT IGNORE INTO lanrato_configuracion (id_cuenta_mail_solvirel, cuenta_mail_solvirel, ruta_destino_ficheros, ruta_previsualizar, ruta_ficheros_historicos) VALUES
-  (1, 'facturas@empresa.example', '\\srv\\bralatro\\facturas\\yyyy\\', '\\srv\\bralatro\\previsualizar\\', '\\srv\\bralatro\\historicos\\');
+  (1, 'facturas@empresa.example', '/srv/bralatro/facturas/yyyy/', '/srv/bralatro/previsualizar/', '/srv/bralatro/historicos/');
 INSERT IGNORE INTO lanrato_password (id_password, password, id_cuenta_mail_solvirel, e_crear, f_crear) VALUES
   (1, 'FacturasDemo2026', 1, 1001, '2026-01-01 09:00:00');
 
@@ -34,3 +34,14 @@ INSERT IGNORE INTO lanrato_proveedores (id_proveedor, cif, nombre, e_mail, is_ha
 
 INSERT IGNORE INTO asuntos_odoo (cod_asunto, nombre_asunto) VALUES
   ('PRY001', 'Mantenimiento oficinas'), ('PRY002', 'Obra nave central');
+
+-- The link with lanrato.GENERAL_INDEX only takes downloaded files above id 11900.
+ALTER TABLE lanrato_uids_email_hash_files AUTO_INCREMENT = 12000;
+
+-- Documents of lanrato for the attachments of the demo mailbox (<MD5>_<name> as downloaded).
+INSERT IGNORE INTO lanrato.GENERAL_INDEX (ID_GENERAL_INDEX, ID_DOC, IMPORTDATA$FILENAME, ACCOUNTING$DOCUMENTREFNUMBER, ACCOUNTING$ACCOUNTINGSTATUS, ACCOUNTING$DOCUMENTDESCRIPTION, ACCOUNTING$COMPANYNAME, WORKFLOW$WFDOCUMENTSTATE, INVOICEHEADER$INVOICENUMBER, INVOICEHEADER$INVOICEDATE, INVOICETOTALS$IMPORTENETO, INVOICETOTALS$INVOICETOTAL, HEADER$EDOCTYPE, PARTIES$TITULARVATID, PARTIES$TITULARNAME, PARTIES$TERCEROVATID) VALUES
+  (501, 'DOC0501', '88918BD5EDBEA61EBCD6583E7872E0EE_F-2026-001.pdf', '260001', 'Processing', '', 'EMPRESA', NULL, 'F-2026-001', '2026-11-02', 1000.00, 1210.00, 'FacturaRecibida', 'B11111111', 'SUMINISTROS NORTE SL', 'A21268180'),
+  (502, 'DOC0502', '440D46EA07FFEE5656CE2C53FD528F84_factura_sur_77.pdf', '260002', 'Processing', '', 'EMPRESA', NULL, '77', '2026-11-03', 1000.00, 1210.00, 'FacturaRecibida', 'B22222222', 'TRANSPORTES SUR SA', 'A21268180');
+INSERT IGNORE INTO lanrato.CUSTOM (ID_GENERAL_INDEX, CUSTOM$VARCHAR02P, CUSTOM$VARCHAR04P, CUSTOM$DATE01P, CUSTOM$MASTERID) VALUES
+  (501, NULL, NULL, NULL, 'M501'),
+  (502, NULL, NULL, NULL, 'M502');
