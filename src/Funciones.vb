@@ -724,6 +724,9 @@ WHERE u.f_eliminar IS NULL AND u.id_cuenta_mail_solvirel = " + CStr(id_cuenta_ma
             email.IsBodyHtml = True
             email.Subject = asunto
             email.IsBodyHtml = True
+            ' Mono's SmtpClient writes a view with no Body beside attachments without its MIME boundary,
+            ' and drops the view's image: with an empty Body it sends them as multipart/alternative.
+            email.Body = ""
             'Agrego los archivos adjuntos
             If adjuntos.Count <> 0 Then
                 For Each path_file As String In adjuntos

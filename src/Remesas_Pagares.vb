@@ -393,7 +393,7 @@ AND NumEfectoAgrupacion_ IN ( SELECT NumEfectoAgrupacion_ FROM `mu" &
                 Next
                 Dim fila_existente As Boolean = False
                 For Each fila As DataRow In dt_envios.Rows
-                    If fila("id_proveedor") = nueva_fila(0) Then
+                    If fila("id_proveedor") = nueva_fila("id_proveedor") Then
                         fila_existente = True
                         Exit For
                     End If
@@ -656,7 +656,7 @@ AND NumEfectoAgrupacion_ IN ( SELECT NumEfectoAgrupacion_ FROM `mu" &
             End If
             If pt = 0 Then
                 asunto = "Pagarés enviados"
-                texto = buenos_dias_tardes & ". " & "<br> " & " Con fecha " & CDate(valor_inicial).ToShortDateString & " se han enviado los pagarés correspondientes a las siguientes facturas. "
+                texto = buenos_dias_tardes & ". " & "<br> " & " Con fecha " & Today.ToShortDateString & " se han enviado los pagarés correspondientes a las siguientes facturas. "
             ElseIf pt = 1 Then
                 asunto = "Abono Factura por Transferencia"
                 texto = buenos_dias_tardes & ". " & "<br> " & " Con fecha " & CDate(valor_inicial).ToShortDateString & " se han abonado mediante transferencia las siguientes facturas. "

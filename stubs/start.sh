@@ -29,6 +29,11 @@ if [ ! -f /etc/bralatro/localhost.crt ]; then
     -addext "subjectAltName=DNS:localhost,IP:127.0.0.1" \
     -keyout /etc/bralatro/localhost.key -out /etc/bralatro/localhost.crt 2>/dev/null
 fi
+if [ ! -f /etc/bralatro/localhost.pfx ]; then
+  openssl pkcs12 -export -in /etc/bralatro/localhost.crt -inkey /etc/bralatro/localhost.key \
+    -keypbe PBE-SHA1-3DES -certpbe PBE-SHA1-3DES -macalg sha1 \
+    -out /etc/bralatro/localhost.pfx -passout pass:bralatro
+fi
 if ! cmp -s /etc/bralatro/localhost.crt /usr/local/share/ca-certificates/bralatro-localhost.crt; then
   cp /etc/bralatro/localhost.crt /usr/local/share/ca-certificates/bralatro-localhost.crt
   update-ca-certificates >/dev/null 2>&1
@@ -74,6 +79,15 @@ if ! doveadm -c "$HERE/mail/dovecot.conf" service status >/dev/null 2>&1; then
   mkdir -p /run/bralatro-dovecot
   dovecot -c "$HERE/mail/dovecot.conf" </dev/null >/dev/null 2>&1
   for _ in $(seq 30); do (exec 3<>/dev/tcp/127.0.0.1/995) 2>/dev/null && break; sleep 1; done
+fi
+
+# The SMTP stand-in on 587 (STARTTLS, AUTH against the directory), built and run under Mono.
+if ! (exec 3<>/dev/tcp/127.0.0.1/587) 2>/dev/null; then
+  dotnet build "$HERE/Smtp/ServidorSmtp.vbproj" -nologo -v q -o /opt/bralatro-smtp >/dev/null
+  mkdir -p /var/lib/bralatro-smtp/enviados
+  setsid mono /opt/bralatro-smtp/ServidorSmtp.exe 587 /etc/bralatro/localhost.pfx bralatro \
+    /var/lib/bralatro-smtp/enviados localhost:636 </dev/null >/var/log/bralatro-smtp.log 2>&1 &
+  for _ in $(seq 30); do (exec 3<>/dev/tcp/127.0.0.1/587) 2>/dev/null && break; sleep 1; done
 fi
 
 # The desktop's default viewer for PDF files (Mono's Process.Start hands documents to xdg-open).

@@ -18,6 +18,7 @@ Public Class CorreoTests
         BD.Ejecutar("DELETE FROM lanrato_uids_email_hash_files WHERE id_list_uid NOT IN (SELECT id_list_uid FROM lanrato_uids_email_descargados)")
         BD.Ejecutar("DELETE FROM lanrato_uids_email_no_descargados WHERE e_crear = 1001")
         BD.Ejecutar("DELETE FROM lanrato.GENERAL_INDEX WHERE ID_GENERAL_INDEX = 9001")
+        BD.Ejecutar("DELETE FROM lanrato_respuesta_email WHERE para = @p0", remitente)
     End Sub
 
     ''' <summary>Mail_Files as Panel_Inicio opens it for usuario.admin.</summary>
@@ -26,10 +27,6 @@ Public Class CorreoTests
         Dim ventana As New Mail_Files With {._auth_id = "1001", ._permisos = permisos, ._id_acceso = 0}
         ventana.Show()
         Return ventana
-    End Function
-
-    Private Shared Function Rejilla(ventana As Mail_Files, nombre As String) As DataGridView
-        Return New Funciones(Nothing, "1001").ObtenerControles(Of DataGridView)(ventana).First(Function(g) g.Name = nombre)
     End Function
 
     Private Function FilasDelRemitente(g As DataGridView) As List(Of DataGridViewRow)
@@ -193,5 +190,49 @@ Public Class CorreoTests
                     BD.Ejecutar("DELETE FROM lanrato_password WHERE id_password <> 1")
                 End Try
             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub returning_an_invoice_mails_the_sender_with_reason_copies_and_the_document()
+        buzon.Entregar(remitente, Tuple.Create("factura.pdf", pdf))
+        Dim enviados As New Enviados
+        Dialogos.Probar(
+            Sub(d)
+                Dim ventana = Sesion.Principal()
+                Descargar(ventana, d)
+                Dim nombre = Md5(pdf) & "_factura.pdf"
+                BD.Ejecutar("INSERT INTO lanrato.GENERAL_INDEX (ID_GENERAL_INDEX, ID_DOC, IMPORTDATA$FILENAME, ACCOUNTING$DOCUMENTREFNUMBER) VALUES (9001, 'DOC9001', @p0, '269001')", nombre)
+                d.Respuesta = DialogResult.Yes
+                ventana.bt_general_index.PerformClick()
+                ventana.tb_from.Text = remitente
+                ventana.bt_filtrar.PerformClick()
+                Rejilla(ventana, "dtg_ficheros").Rows(0).Selected = True
+                ventana.bt_devolver_factura.PerformClick()
+                d.Tomar()
+
+                Dim correo = Application.OpenForms.OfType(Of Email)().Single()
+                Assert.Equal(remitente, correo.tb_para.Text)
+                correo.cb_asunto.SelectedValue = 2
+                Assert.Equal("Devolución factura factura", correo.tb_asunto.Text)
+                Assert.Equal("La factura factura no coincide con el importe del pedido. Motivo: Importe incorrecto.", correo.tb_texto_por_defecto.Text)
+                correo.tb_concopia.Text = "otra@prueba.example"
+                correo.bt_anadir_concopia.PerformClick()
+                correo.bt_enviar.PerformClick()
+                Assert.Equal({"Va a enviar un correo de devolución de factura, ¿Es correcto?", "Correcto", "Mensaje enviado correctamente."}, d.Tomar())
+
+                ' The first double-click redraws the label under the file's name; the next one removes it.
+                For vez = 1 To 2
+                    Dim adjunto = correo.tlp_adjuntar_doc.Controls.OfType(Of Label)().Single()
+                    adjunto.GetType().GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(adjunto, {EventArgs.Empty})
+                Next
+                Assert.Empty(correo.tlp_adjuntar_doc.Controls.OfType(Of Label)())
+            End Sub)
+        Dim mensaje = enviados.Nuevos().Single()
+        Assert.Equal(remitente, mensaje.To.Mailboxes.Single().Address)
+        Assert.Equal({"contabilidad.proveedores@empresa.example", "otra@prueba.example"}, mensaje.Cc.Mailboxes.Select(Function(m) m.Address).OrderBy(Function(a) a))
+        Assert.Equal("Devolución factura factura", mensaje.Subject)
+        Assert.Equal(Md5(pdf) & "_factura.pdf", mensaje.Attachments.OfType(Of MimeKit.MimePart)().Single().FileName)
+        Assert.Contains("Motivo: Importe incorrecto.", mensaje.HtmlBody)
+        Assert.Equal(1, CInt(BD.Valor("SELECT enviado FROM lanrato_respuesta_email WHERE para = @p0 AND id_motivo = 2", remitente)))
     End Sub
 End Class

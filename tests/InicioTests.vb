@@ -4,16 +4,6 @@ Imports BralaTro
 Public Class InicioTests
     Inherits ConServidores
 
-    ''' <summary>Signs in through the startup form, the default instance of Panel_Inicio.</summary>
-    Private Function Entrar(usuario As String, clave As String) As Panel_Inicio
-        Dim inicio = BralaTro.My.MyProject.Forms.Panel_Inicio
-        inicio.Show()
-        inicio.email.Text = usuario
-        inicio.password.Text = clave
-        inicio.btn_autenticar.PerformClick()
-        Return inicio
-    End Function
-
     <Fact>
     Public Sub sign_in_opens_Mail_Files_records_the_session_and_closing_ends_it()
         BD.Ejecutar("INSERT INTO gstpr_acceso (usuario, fecha_acceso) VALUES (1001, NOW())")

@@ -1,0 +1,133 @@
+Imports BralaTro
+
+''' <summary>Jobs 17 to 19: Remesas_Pagares, opened from Mail_Files after signing in.</summary>
+Public Class RemesasPagaresTests
+    Inherits ConServidores
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        BD.Ejecutar("DELETE FROM lanrato_respuesta_email WHERE e_crear = 1001 AND asunto IN ('Pagarés enviados', 'Abono Factura por Confirming')")
+        BD.Ejecutar("DELETE FROM lanrato_proveedores WHERE cif = 'B11111111' AND f_eliminar IS NOT NULL")
+        BD.Ejecutar("UPDATE lanrato_proveedores SET e_mail = 'facturacion@norte.example' WHERE id_proveedor = 1")
+    End Sub
+
+    Private Shared Function Abrir() As Remesas_Pagares
+        Principal().bt_pagares.PerformClick()
+        Return Application.OpenForms.OfType(Of Remesas_Pagares)().Single()
+    End Function
+
+    ''' <summary>Picks the kind (0 pagaré, 1 transfer, 2 confirming) and types its start number or date.</summary>
+    Private Shared Sub Elegir(ventana As Remesas_Pagares, tipo As Integer, valor As Object)
+        Dim f As New Funciones(Nothing, "1001")
+        Select Case tipo
+            Case 0
+                ventana.rb_pagare.Checked = True
+                f.ObtenerControles(Of TextBox)(ventana.tlp_valor_inicial).Single(Function(t) t.Name = "tb_n_pagare").Text = CStr(valor)
+            Case Else
+                If tipo = 1 Then ventana.rb_transferencia.Checked = True Else ventana.rb_confirming.Checked = True
+                f.ObtenerControles(Of DateTimePicker)(ventana.tlp_valor_inicial).Single(Function(t) t.Name = "dtp_fecha_trasferencia").Value = CDate(valor)
+        End Select
+    End Sub
+
+    Private Shared Function Columna(g As DataGridView, nombre As String) As List(Of String)
+        Return g.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(nombre).Value)).ToList()
+    End Function
+
+    <Fact>
+    Public Sub listings_of_pagares_transfers_and_confirming_with_the_due_date_filter()
+        Dialogos.Probar(
+            Sub(d)
+                Dim ventana = Abrir()
+                Elegir(ventana, 0, 5001)
+                ventana.bt_filtro_pagares_sage.PerformClick()
+                Assert.Equal({"Se muestran los pagares generados desde el número 5001. Proceso terminado."}, d.Tomar())
+                Assert.Equal({"5001", "5002"}, Columna(Rejilla(ventana.gb_pagares, "dtg_pagares"), "NumeroTalon").OrderBy(Function(t) t))
+
+                ventana.ck_filtro_vencimiento.Checked = True
+                Dim fechas = New Funciones(Nothing, "1001").ObtenerControles(Of Button)(ventana.gb_filtro_vencimiento)
+                Assert.Equal(2, fechas.Count)
+                Dim enero = fechas.Single(Function(b) CDate(b.Text) = New Date(2027, 1, 15))
+                enero.GetType().GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+                    Invoke(enero, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+                ventana.bt_filtro_pagares_sage.PerformClick()
+                Assert.Equal({"5001"}, Columna(Rejilla(ventana.gb_pagares, "dtg_pagares"), "NumeroTalon"))
+                ventana.ck_filtro_vencimiento.Checked = False
+
+                Elegir(ventana, 1, "2026-12-10")
+                ventana.bt_filtro_pagares_sage.PerformClick()
+                Dim transferencias = Rejilla(ventana.gb_pagares, "dtg_pagares")
+                Assert.Equal({"F-2026-002"}, Columna(transferencias, "SuFacturaNo"))
+                Assert.Equal({"BANCO UNO"}, Columna(transferencias, "Banco"))
+
+                Elegir(ventana, 2, "2026-12-11")
+                ventana.bt_filtro_pagares_sage.PerformClick()
+                Assert.Equal({"PE-88"}, Columna(Rejilla(ventana.gb_pagares, "dtg_pagares"), "SuFacturaNo"))
+                d.Tomar()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub send_list_takes_each_supplier_once_and_the_email_changes_with_history()
+        Dialogos.Probar(
+            Sub(d)
+                Dim ventana = Abrir()
+                Elegir(ventana, 0, 5001)
+                ventana.bt_proveedores_pagares.PerformClick()
+                Dim proveedores = Rejilla(ventana.gb_proveedores, "dtg_proveedores")
+                Assert.Equal({"B11111111", "B22222222"}, Columna(proveedores, "cif").OrderBy(Function(c) c))
+
+                ventana.bt_anadir_proveedor.PerformClick()
+                ventana.bt_anadir_proveedor.PerformClick()
+                Dim envio = Rejilla(ventana.gb_proveedores_envio, "dtg_proveedores_envio")
+                Assert.Equal({"B11111111", "B22222222"}, Columna(envio, "cif").OrderBy(Function(c) c))
+
+                envio.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells("cif").Value) = "B22222222").Cells("eliminar").Value = True
+                ventana.bt_quitar_proveedor.PerformClick()
+                Assert.Equal({"B11111111"}, Columna(Rejilla(ventana.gb_proveedores_envio, "dtg_proveedores_envio"), "cif"))
+                ventana.bt_limpiar_envio_pagares.PerformClick()
+                Assert.Equal(0, Rejilla(ventana.gb_proveedores_envio, "dtg_proveedores_envio").RowCount)
+
+                For Each fila As DataGridViewRow In proveedores.Rows
+                    fila.Cells("enviar").Value = CStr(fila.Cells("cif").Value) = "B11111111"
+                Next
+                d.Entradas.Enqueue("nuevo.norte@prueba.example")
+                ventana.bt_cambiar_correo.PerformClick()
+                Assert.Equal({"Introduce los correos que deseas guardar en la base de datos.", "Se ha modificado el correo"}, d.Tomar())
+                Assert.Equal("nuevo.norte@prueba.example", BD.Valor("SELECT e_mail FROM lanrato_proveedores WHERE id_proveedor = 1"))
+                Assert.Equal("facturacion@norte.example", BD.Valor("SELECT e_mail FROM lanrato_proveedores WHERE cif = 'B11111111' AND f_eliminar IS NOT NULL ORDER BY id_proveedor DESC LIMIT 1"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub send_mails_each_supplier_its_pagares_and_its_confirming_with_the_bank()
+        Dim enviados As New Enviados
+        Dialogos.Probar(
+            Sub(d)
+                Dim ventana = Abrir()
+                Elegir(ventana, 0, 5001)
+                ventana.bt_proveedores_pagares.PerformClick()
+                For Each fila As DataGridViewRow In Rejilla(ventana.gb_proveedores, "dtg_proveedores").Rows
+                    fila.Cells("enviar").Value = CStr(fila.Cells("cif").Value) = "B11111111"
+                Next
+                ventana.bt_anadir_proveedor.PerformClick()
+                ventana.bt_enviar.PerformClick()
+                Assert.Equal({"Se han enviado correctamente 1 email, de un total de 1 marcados para enviar. Proceso terminado"}, d.Tomar())
+
+                Elegir(ventana, 2, "2026-12-11")
+                ventana.bt_proveedores_pagares.PerformClick()
+                ventana.bt_limpiar_envio_pagares.PerformClick()
+                ventana.bt_anadir_proveedor.PerformClick()
+                ventana.bt_enviar.PerformClick()
+                Assert.Equal({"Se han enviado correctamente 1 email, de un total de 1 marcados para enviar. Proceso terminado"}, d.Tomar())
+            End Sub)
+        Dim mensajes = enviados.Nuevos()
+        Assert.Equal({"facturacion@norte.example", "pedidos@este.example"}, mensajes.Select(Function(m) m.To.Mailboxes.Single().Address))
+        Assert.Equal("Pagarés enviados", mensajes(0).Subject)
+        Assert.Contains(" Con fecha " & Today.ToShortDateString & " se han enviado los pagarés", mensajes(0).HtmlBody)
+        Assert.Contains(">5001</td>", mensajes(0).HtmlBody)
+        Assert.Contains(">F-2026-001</td>", mensajes(0).HtmlBody)
+        Assert.Equal("Abono Factura por Confirming", mensajes(1).Subject)
+        Assert.Contains("mediante confirming (BANCO DOS)", mensajes(1).HtmlBody)
+        Assert.Equal(2L, CLng(BD.Valor("SELECT COUNT(*) FROM lanrato_respuesta_email WHERE e_crear = 1001 AND enviado = 1 AND asunto IN ('Pagarés enviados', 'Abono Factura por Confirming')")))
+    End Sub
+End Class
