@@ -85,3 +85,5 @@ INSERT IGNORE INTO murano.murano_LineasAlbaranProveedor (SerieAlbaran, NumeroAlb
   ('', 6001, 1, '', 5001, 'PRY001', 600.00),
   ('', 6001, 2, '', 5001, 'PRY001', 400.00),
   ('', 6002, 1, '', 5002, 'PRY002', 1000.00);
+INSERT IGNORE INTO lanrato_motivos_respuesta_email (id_motivo, cod_motivo, asunto_motivo, texto_motivo, tipo_correo) VALUES
+  (4, 'Sin albarán', 'Factura @factura de @empresa sin albarán', 'La factura @factura no tiene albarán de entrada. Motivo: @motivo.', 'comprador');

@@ -1,0 +1,52 @@
+Imports System.Text
+Imports BralaTro
+
+''' <summary>Job 25 (sending): notifying the buyer from Matching_bills through Email_compradores.</summary>
+Public Class CompradoresTests
+    Inherits ConServidores
+    Implements IDisposable
+
+    Private ReadOnly nombre As String = Guid.NewGuid().ToString("N").ToUpper() & "_F-2026-001.pdf"
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        BD.Ejecutar("DELETE FROM lanrato_uids_email_hash_files WHERE nombre_file = @p0", nombre)
+        BD.Ejecutar("DELETE FROM lanrato_respuesta_email WHERE documento = '260001' AND e_crear = 1001")
+        File.Delete("/srv/bralatro/previsualizar/" & nombre)
+    End Sub
+
+    <Fact>
+    Public Sub buyer_of_the_order_gets_the_notice_with_the_invoice()
+        ' The invoice 260001 as downloaded and linked with lanrato.
+        File.WriteAllText("/srv/bralatro/previsualizar/" & nombre, "%PDF-1.4 factura F-2026-001")
+        BD.Ejecutar("INSERT INTO lanrato_uids_email_hash_files (hash_file, id_list_uid, nombre_file, e_crear, f_crear, ACCOUNTING$DOCUMENTREFNUMBER, ID_DOC) VALUES ('', 0, @p0, 1001, NOW(), '260001', 'DOC0501')", nombre)
+        Dim enviados As New Enviados
+        Dialogos.Probar(
+            Sub(d)
+                Principal().bt_matching.PerformClick()
+                Dim casar = Application.OpenForms.OfType(Of Matching_bills)().Single()
+                Dim proveedores = Rejilla(casar, "dtg_proveedores")
+                Pulsar(proveedores, "CellDoubleClick", "CIF", proveedores.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells("CIF").Value) = "B11111111").Index)
+                Dim facturas = Rejilla(casar, "dtg_Facturas_lanrato")
+                facturas.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells("Documento").Value) = "260001").Selected = True
+                Dim pedidos = Rejilla(casar, "dtg_pedidos_albaranes_sage")
+                pedidos.ClearSelection()
+                pedidos.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells("NumeroPedido").Value) = "5001").Selected = True
+                Call New Funciones(Nothing, "1001").ObtenerControles(Of Button)(casar).Single(Function(b) b.Name = "bt_comprador_responsable").PerformClick()
+
+                Dim correo = Application.OpenForms.OfType(Of Email_compradores)().Single()
+                Assert.Equal("comprador.uno@empresa.example", correo.tb_para.Text)
+                correo.cb_asunto.SelectedValue = 4
+                Assert.Equal("Factura F-2026-001 de SUMINISTROS NORTE SL sin albarán 1º aviso", correo.tb_asunto.Text)
+                d.Respuesta = DialogResult.Yes
+                correo.bt_enviar.PerformClick()
+                Assert.Equal("Mensaje enviado correctamente.", d.Tomar().Last())
+            End Sub)
+        Dim mensaje = enviados.Nuevos().Single()
+        Assert.Equal("comprador.uno@empresa.example", mensaje.To.Mailboxes.Single().Address)
+        Assert.Equal({"copia.compras1@empresa.example", "copia.compras2@empresa.example"}, mensaje.Cc.Mailboxes.Select(Function(m) m.Address).OrderBy(Function(a) a))
+        Assert.Equal("Factura F-2026-001 de SUMINISTROS NORTE SL sin albarán 1º aviso", mensaje.Subject)
+        Assert.Equal(nombre, mensaje.Attachments.OfType(Of MimeKit.MimePart)().Single().FileName)
+        Assert.Contains("no tiene albarán de entrada", mensaje.HtmlBody)
+        Assert.Equal(1, CInt(BD.Valor("SELECT enviado FROM lanrato_respuesta_email WHERE documento = '260001' AND id_motivo = 4 AND e_crear = 1001")))
+    End Sub
+End Class
