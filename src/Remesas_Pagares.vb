@@ -837,7 +837,7 @@ AND NumEfectoAgrupacion_ IN ( SELECT NumEfectoAgrupacion_ FROM `mu" &
             ' lista_vencimientos_incluidos treats a button with Tag 1 as selected and parses its
             ' Text back into a date. That text must stay a date string.
             bt_vencimiento = _funciones.crear_cuadro_herramienta(5, "bt_" & columna & "_" & fila, ed_oelv("FechaVencimiento"), 0, 1)
-            AddHandler bt_vencimiento.Click, AddressOf _funciones.seleccionar_boton
+            AddHandler bt_vencimiento.MouseClick, AddressOf _funciones.seleccionar_boton
             tlp_vencimientos.Controls.Add(bt_vencimiento, columna, fila)
             If columna = 2 Then
                 columna = 0

@@ -47,8 +47,7 @@ Public Class RemesasPagaresTests
                 Dim fechas = New Funciones(Nothing, "1001").ObtenerControles(Of Button)(ventana.gb_filtro_vencimiento)
                 Assert.Equal(2, fechas.Count)
                 Dim enero = fechas.Single(Function(b) CDate(b.Text) = New Date(2027, 1, 15))
-                enero.GetType().GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
-                    Invoke(enero, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+                Clic(enero)
                 ventana.bt_filtro_pagares_sage.PerformClick()
                 Assert.Equal({"5001"}, Columna(Rejilla(ventana.gb_pagares, "dtg_pagares"), "NumeroTalon"))
                 ventana.ck_filtro_vencimiento.Checked = False

@@ -23,6 +23,15 @@ Public Module Sesion
         Return New Funciones(Nothing, "1001").ObtenerControles(Of DataGridView)(contenedor).First(Function(g) g.Name = nombre)
     End Function
 
+    ''' <summary>A left click of the mouse on a control, through its window messages as the X server sends them.</summary>
+    Public Sub Clic(c As Control)
+        Dim procedimiento = GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        For Each mensaje In {&H201, &H202}
+            Dim m = Message.Create(c.Handle, mensaje, New IntPtr(If(mensaje = &H201, 1, 0)), New IntPtr(5 + (5 << 16)))
+            procedimiento.Invoke(c, {m})
+        Next
+    End Sub
+
     ''' <summary>Raises a grid's cell event as a click of the user does.</summary>
     Public Sub Pulsar(g As DataGridView, evento As String, columna As String, fila As Integer)
         g.GetType().GetMethod("On" & evento, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
