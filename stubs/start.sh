@@ -53,6 +53,7 @@ fi
 mariadb < "$ROOT/src/Database/intranet.sql"
 mariadb < "$HERE/db/otros_sistemas.sql"
 mariadb < "$HERE/db/demo.sql"
+mariadb < "$HERE/db/sqlserver.sql"
 
 # slapd: ldaps on 636 and StartTLS on 389, on 127.0.0.1, with the demo people.
 if ! ldapsearch -x -H ldap://127.0.0.1:389/ -b "" -s base >/dev/null 2>&1; then
@@ -90,9 +91,25 @@ if ! (exec 3<>/dev/tcp/127.0.0.1/587) 2>/dev/null; then
   for _ in $(seq 30); do (exec 3<>/dev/tcp/127.0.0.1/587) 2>/dev/null && break; sleep 1; done
 fi
 
+# The SQL Server stand-in on 1433 (TDS), handing each batch to MariaDB, built and run under Mono.
+if ! (exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null; then
+  dotnet build "$HERE/Tds/ServidorTds.vbproj" -nologo -v q -o /opt/bralatro-tds >/dev/null
+  setsid mono /opt/bralatro-tds/ServidorTds.exe 1433 127.0.0.1 3306 </dev/null >/var/log/bralatro-tds.log 2>&1 &
+  for _ in $(seq 30); do (exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null && break; sleep 1; done
+fi
+
 # The desktop's default viewer for PDF files (Mono's Process.Start hands documents to xdg-open).
 xdg-mime default mupdf.desktop application/pdf
 
 # Demo folders named by lanrato_configuracion (MONO_IOMAP=all maps the backslashes).
 mkdir -p /srv/bralatro/previsualizar /srv/bralatro/historicos "/srv/bralatro/facturas/$(date +%Y)"
+# QDOC files of the demo documents, in the historic folder and under the document share.
+for doc in DOC0501 DOC0502; do
+  for base in /srv/bralatro/historicos /srv-documentos.example/Quantyca/Repositorio/Repositories/CuentaCliente_19593/Documents; do
+    if [ ! -f "$base/$doc/$doc.QDOC" ]; then
+      mkdir -p "$base/$doc"
+      printf '%s\r' '<?xml version="1.0" encoding="utf-8"?>' "<Document><Id>$doc</Id><Header><State01>No contabilizado</State01><Analytic03></Analytic03><Varchar04P></Varchar04P><Varchar06P></Varchar06P><AccountingStatus>Processing</AccountingStatus></Header></Document>" > "$base/$doc/$doc.QDOC"
+    fi
+  done
+done
 echo "stubs/start.sh: servers ready"

@@ -71,3 +71,13 @@ Public Module BD
         Valor(sql, parametros)
     End Sub
 End Module
+
+''' <summary>Reads and restores rows behind the SQL Server stand-in, through the program's own connection.</summary>
+Public Module Sage
+    Public Function Valor(sql As String) As Object
+        Using cnx As New BralaTro.Conexion_sage()
+            cnx.Abrir()
+            Return New System.Data.SqlClient.SqlCommand(sql, cnx.conexion_sage).ExecuteScalar()
+        End Using
+    End Function
+End Module
