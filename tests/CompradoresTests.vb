@@ -12,7 +12,13 @@ Public Class CompradoresTests
         BD.Ejecutar("DELETE FROM lanrato_uids_email_hash_files WHERE nombre_file = @p0", nombre)
         BD.Ejecutar("DELETE FROM lanrato_respuesta_email WHERE documento = '260001' AND e_crear = 1001")
         File.Delete("/srv/bralatro/previsualizar/" & nombre)
+        File.WriteAllText(Qdoc, qdocAntes)
+        Sage.Valor("UPDATE [CuentaCliente_19593].[dbo].[GENERAL_INDEX] SET [CUSTOM$VARCHAR06P] = NULL WHERE [ID_GENERAL_INDEX] = 501")
+        BD.Ejecutar("DELETE FROM lanrato_matching_bills_updates_ejecutados WHERE e_crear = 1001")
     End Sub
+
+    Private Const Qdoc As String = "/srv/bralatro/historicos/DOC0501/DOC0501.QDOC"
+    Private ReadOnly qdocAntes As String = File.ReadAllText(Qdoc)
 
     <Fact>
     Public Sub buyer_of_the_order_gets_the_notice_with_the_invoice()
@@ -48,5 +54,9 @@ Public Class CompradoresTests
         Assert.Equal(nombre, mensaje.Attachments.OfType(Of MimeKit.MimePart)().Single().FileName)
         Assert.Contains("no tiene albarán de entrada", mensaje.HtmlBody)
         Assert.Equal(1, CInt(BD.Valor("SELECT enviado FROM lanrato_respuesta_email WHERE documento = '260001' AND id_motivo = 4 AND e_crear = 1001")))
+        ' The first notice is noted on SQL Server (id_matching 11) and in the QDOC file (12).
+        Dim nota = CStr(Sage.Valor("SELECT [CUSTOM$VARCHAR06P] FROM [CuentaCliente_19593].[dbo].[GENERAL_INDEX] WHERE [ID_GENERAL_INDEX] = 501"))
+        Assert.StartsWith("FCT. Email a comprador.uno el " & Today.ToString("dd/MM/yyyy"), nota)
+        Assert.Contains("<Varchar06P>" & nota & "</Varchar06P>", File.ReadAllText(Qdoc))
     End Sub
 End Class

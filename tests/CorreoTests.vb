@@ -19,6 +19,9 @@ Public Class CorreoTests
         BD.Ejecutar("DELETE FROM lanrato_uids_email_no_descargados WHERE e_crear = 1001")
         BD.Ejecutar("DELETE FROM lanrato.GENERAL_INDEX WHERE ID_GENERAL_INDEX = 9001")
         BD.Ejecutar("DELETE FROM lanrato_respuesta_email WHERE para = @p0", remitente)
+        BD.Ejecutar("DELETE FROM lanrato_matching_bills_updates_ejecutados WHERE e_crear = 1001")
+        Sage.Valor("DELETE FROM [CuentaCliente_19593].[dbo].[GENERAL_INDEX] WHERE [ID_GENERAL_INDEX] = 9001")
+        If Directory.Exists("/srv/bralatro/historicos/DOC9001") Then Directory.Delete("/srv/bralatro/historicos/DOC9001", True)
     End Sub
 
     ''' <summary>Mail_Files as Panel_Inicio opens it for usuario.admin.</summary>
@@ -202,6 +205,9 @@ Public Class CorreoTests
                 Descargar(ventana, d)
                 Dim nombre = Md5(pdf) & "_factura.pdf"
                 BD.Ejecutar("INSERT INTO lanrato.GENERAL_INDEX (ID_GENERAL_INDEX, ID_DOC, IMPORTDATA$FILENAME, ACCOUNTING$DOCUMENTREFNUMBER) VALUES (9001, 'DOC9001', @p0, '269001')", nombre)
+                Sage.Valor("INSERT INTO [CuentaCliente_19593].[dbo].[GENERAL_INDEX] ([ID_GENERAL_INDEX], [ID_DOC], [ACCOUNTING$ACCOUNTINGSTATUS]) VALUES (9001, 'DOC9001', 'Processing')")
+                Directory.CreateDirectory("/srv/bralatro/historicos/DOC9001")
+                File.WriteAllText("/srv/bralatro/historicos/DOC9001/DOC9001.QDOC", "<Document><State01>No contabilizado</State01><Varchar04P></Varchar04P><AccountingStatus>Processing</AccountingStatus></Document>" & vbCr)
                 d.Respuesta = DialogResult.Yes
                 ventana.bt_general_index.PerformClick()
                 ventana.tb_from.Text = remitente
@@ -234,5 +240,12 @@ Public Class CorreoTests
         Assert.Equal(Md5(pdf) & "_factura.pdf", mensaje.Attachments.OfType(Of MimeKit.MimePart)().Single().FileName)
         Assert.Contains("Motivo: Importe incorrecto.", mensaje.HtmlBody)
         Assert.Equal(1, CInt(BD.Valor("SELECT enviado FROM lanrato_respuesta_email WHERE para = @p0 AND id_motivo = 2", remitente)))
+        ' The returned invoice is marked on SQL Server (templates 110) and in its QDOC file (111).
+        Assert.Equal("Incontabilizable|Devuelta|" & Today.ToString("yyyy-MM-dd"), CStr(Sage.Valor("SELECT CONCAT([ACCOUNTING$ACCOUNTINGSTATUS], '|', [WORKFLOW$WFDOCUMENTSTATE], '|', [CUSTOM$DATE01P]) FROM [CuentaCliente_19593].[dbo].[GENERAL_INDEX] WHERE [ID_GENERAL_INDEX] = 9001")))
+        Assert.StartsWith("FCT. ", CStr(Sage.Valor("SELECT [CUSTOM$VARCHAR04P] FROM [CuentaCliente_19593].[dbo].[GENERAL_INDEX] WHERE [ID_GENERAL_INDEX] = 9001")))
+        Dim qdoc = File.ReadAllText("/srv/bralatro/historicos/DOC9001/DOC9001.QDOC")
+        Assert.Contains("<AccountingStatus>Incontabilizable</AccountingStatus>", qdoc)
+        Assert.Contains("<Varchar04P>FCT. ", qdoc)
+        Assert.Equal(1L, CLng(BD.Valor("SELECT COUNT(*) FROM lanrato_matching_bills_updates_ejecutados WHERE e_crear = 1001 AND resultado = 'correcto' AND sql_ LIKE '%Incontabilizable%'")))
     End Sub
 End Class

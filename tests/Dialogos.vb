@@ -6,7 +6,7 @@ Imports System.Threading
 ''' Runs a test's forms on a fresh thread of their own (the program ends a thread's message loop
 ''' with Application.ExitThread, which would reach the next test), while another thread answers
 ''' each modal message box that opens (MsgBox, MessageBox: found among Application.OpenForms) and
-''' keeps its text; an InputBox gets the next of Entradas.
+''' keeps its text; an InputBox or a file dialog gets the next of Entradas.
 ''' </summary>
 Public Class Dialogos
     Private ReadOnly textos As New List(Of String)
@@ -53,6 +53,14 @@ Public Class Dialogos
                                 End SyncLock
                                 Dim r = d.Respuesta
                                 f.BeginInvoke(Sub() f.DialogResult = r)
+                            ElseIf f.GetType().FullName = "System.Windows.Forms.CommonDialog+DialogForm" Then
+                                ' Mono's OpenFileDialog: the file name box gets the next of Entradas, then Open.
+                                f.Tag = "respondido"
+                                Dim ruta = If(d.Entradas.Count > 0, d.Entradas.Dequeue(), "")
+                                f.BeginInvoke(Sub()
+                                                  f.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = ruta
+                                                  f.Controls.OfType(Of Button)().First(Function(b) b.Text = "Open").PerformClick()
+                                              End Sub)
                             ElseIf f.GetType() Is GetType(Form) AndAlso f.Controls.OfType(Of TextBox)().Any() Then
                                 ' VB's InputBox under Mono: a plain form with a label, a text box and OK.
                                 f.Tag = "respondido"
