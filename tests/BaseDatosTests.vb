@@ -78,4 +78,13 @@ Public Class BaseDatosTests
         Assert.Equal("", f.consulta_string("SELECT f_eliminar FROM lanrato_configuracion WHERE id_cuenta_mail_solvirel = 1", "f_eliminar"))
         Assert.Equal("", New Consultas(New ArrayList, "1001").consulta_string("SELECT cif FROM lanrato_proveedores WHERE id_proveedor = -1", "cif"))
     End Sub
+
+    <Fact>
+    Public Sub a_statement_sql_server_refuses_returns_0_and_is_logged()
+        Dim c As New Consultas(New ArrayList, "1001")
+        Assert.Equal(1, c.ejecutar_update_sage("UPDATE [Logic].[dbo].[CabeceraAlbaranProveedor] SET [StatusFacturado] = 0 WHERE [IdAlbaranPro] = 'NINGUNO';"))
+        Assert.Equal(0, c.ejecutar_update_sage("UPDATE [Logic].[dbo].[NoExiste] SET [x] = 1 WHERE [y] = '" & cif & "';"))
+        Assert.Contains("NoExiste", CStr(BD.Valor("SELECT ex FROM cptcn_log WHERE descripcion LIKE @p0", "%" & cif & "%")))
+        BD.Ejecutar("DELETE FROM cptcn_log WHERE descripcion LIKE @p0", "%" & cif & "%")
+    End Sub
 End Class

@@ -122,4 +122,23 @@ Public Class EstadoFacturasTests
         Assert.Contains("<td valign=top;border:solid windowtext 1.5pt;" & vbLf & "  padding:0cm 5.4pt 0cm 5.4pt'>F-2026-001</td>", mensaje.HtmlBody.Replace(vbCrLf, vbLf))
         Assert.Equal(1, CInt(BD.Valor("SELECT enviado FROM lanrato_respuesta_email WHERE para = 'facturacion@norte.example' AND asunto = 'Estado Facturas Proveedores' ORDER BY f_crear DESC LIMIT 1")))
     End Sub
+
+    <Fact>
+    Public Sub a_send_the_mail_server_refuses_is_logged_as_not_sent()
+        Dim enviados As New Enviados
+        Dialogos.Probar(
+            Sub(d)
+                Dim ventana = Abrir()
+                BralaTro.My.MyProject.Forms.Panel_Inicio.contraseña = "otra"
+                Marcar(ventana, "B11111111")
+                ventana.bt_anadir_proveedor.PerformClick()
+                ventana.bt_enviar.PerformClick()
+                Dim mensajes = d.Tomar()
+                Assert.StartsWith("Excepcion: ", mensajes(0))
+                Assert.Equal("Se ha producido un error al enviar alguno de los correos indicados. Proceso terminado", mensajes.Last())
+            End Sub)
+        Assert.Empty(enviados.Nuevos())
+        Assert.Equal(0, CInt(BD.Valor("SELECT enviado FROM lanrato_respuesta_email WHERE para = 'facturacion@norte.example' AND asunto = 'Estado Facturas Proveedores' ORDER BY f_crear DESC LIMIT 1")))
+        Assert.Equal(1L, CLng(BD.Valor("SELECT COUNT(*) FROM cptcn_log WHERE descripcion = 'enviado = 0, facturacion@norte.example, Estado Facturas Proveedores' AND f_crear >= NOW() - INTERVAL 1 MINUTE")))
+    End Sub
 End Class
