@@ -10,6 +10,7 @@ Public Class EstadoFacturasTests
     Public Sub Dispose() Implements IDisposable.Dispose
         BD.Ejecutar("DELETE FROM lanrato_proveedores WHERE cif = @p0", cif)
         BD.Ejecutar("DELETE FROM lanrato_respuesta_email WHERE e_crear = 1001 AND asunto = 'Estado Facturas Proveedores'")
+        BD.Ejecutar("DELETE FROM cptcn_log WHERE descripcion = 'enviado = 0, facturacion@norte.example, Estado Facturas Proveedores'")
     End Sub
 
     Private Shared Function Abrir() As Estado_Facturas
@@ -139,6 +140,6 @@ Public Class EstadoFacturasTests
             End Sub)
         Assert.Empty(enviados.Nuevos())
         Assert.Equal(0, CInt(BD.Valor("SELECT enviado FROM lanrato_respuesta_email WHERE para = 'facturacion@norte.example' AND asunto = 'Estado Facturas Proveedores' ORDER BY f_crear DESC LIMIT 1")))
-        Assert.Equal(1L, CLng(BD.Valor("SELECT COUNT(*) FROM cptcn_log WHERE descripcion = 'enviado = 0, facturacion@norte.example, Estado Facturas Proveedores' AND f_crear >= NOW() - INTERVAL 1 MINUTE")))
+        Assert.Equal(1L, CLng(BD.Valor("SELECT COUNT(*) FROM cptcn_log WHERE descripcion = 'enviado = 0, facturacion@norte.example, Estado Facturas Proveedores'")))
     End Sub
 End Class
