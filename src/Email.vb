@@ -69,6 +69,8 @@ End Sub
             tb_para.Text = para
             fn.cargar_combobox(cb_asunto, dt_asuntos)
             cb_asunto.ResetText()
+            ' Under Mono ResetText leaves the first reason selected, so picking it would change nothing.
+            cb_asunto.SelectedIndex = -1
             AddHandler cb_asunto.SelectedIndexChanged, AddressOf cb_asunto_SelectedIndexChanged
             list_cc.Add("contabilidad.proveedores@empresa.example")
             Dim conta_fila As Integer = 0

@@ -78,6 +78,8 @@ WHERE p.NumeroPedido = '" & dt_factura_devuelta.Rows(0)("NumeroPedido").ToString
 
             Call f.cargar_combobox(cb_asunto, dt_listado_motivos)
             cb_asunto.ResetText()
+            ' Under Mono ResetText leaves the first reason selected, so picking it would change nothing.
+            cb_asunto.SelectedIndex = -1
 
             ' The handler is attached only after the second fill and ResetText, so loading the
             ' combo never runs the motive lookup.

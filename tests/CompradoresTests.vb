@@ -41,8 +41,8 @@ Public Class CompradoresTests
 
                 Dim correo = Application.OpenForms.OfType(Of Email_compradores)().Single()
                 Assert.Equal("comprador.uno@empresa.example", correo.tb_para.Text)
-                correo.cb_asunto.SelectedValue = 4
-                Assert.Equal("Factura F-2026-001 de SUMINISTROS NORTE SL sin albarán 1º aviso", correo.tb_asunto.Text)
+                correo.cb_asunto.SelectedValue = 3
+                Assert.Equal("Factura F-2026-001 de SUMINISTROS NORTE SL (260001) 1º aviso", correo.tb_asunto.Text)
                 d.Respuesta = DialogResult.Yes
                 correo.bt_enviar.PerformClick()
                 Assert.Equal("Mensaje enviado correctamente.", d.Tomar().Last())
@@ -50,10 +50,10 @@ Public Class CompradoresTests
         Dim mensaje = enviados.Nuevos().Single()
         Assert.Equal("comprador.uno@empresa.example", mensaje.To.Mailboxes.Single().Address)
         Assert.Equal({"copia.compras1@empresa.example", "copia.compras2@empresa.example"}, mensaje.Cc.Mailboxes.Select(Function(m) m.Address).OrderBy(Function(a) a))
-        Assert.Equal("Factura F-2026-001 de SUMINISTROS NORTE SL sin albarán 1º aviso", mensaje.Subject)
+        Assert.Equal("Factura F-2026-001 de SUMINISTROS NORTE SL (260001) 1º aviso", mensaje.Subject)
         Assert.Equal(nombre, mensaje.Attachments.OfType(Of MimeKit.MimePart)().Single().FileName)
-        Assert.Contains("no tiene albarán de entrada", mensaje.HtmlBody)
-        Assert.Equal(1, CInt(BD.Valor("SELECT enviado FROM lanrato_respuesta_email WHERE documento = '260001' AND id_motivo = 4 AND e_crear = 1001")))
+        Assert.Contains("Tiene pendiente de aprobar la factura F-2026-001. Motivo: Pendiente de aprobar.", mensaje.HtmlBody)
+        Assert.Equal(1, CInt(BD.Valor("SELECT enviado FROM lanrato_respuesta_email WHERE documento = '260001' AND id_motivo = 3 AND e_crear = 1001")))
         ' The first notice is noted on SQL Server (id_matching 11) and in the QDOC file (12).
         Dim nota = CStr(Sage.Valor("SELECT [CUSTOM$VARCHAR06P] FROM [CuentaCliente_19593].[dbo].[GENERAL_INDEX] WHERE [ID_GENERAL_INDEX] = 501"))
         Assert.StartsWith("FCT. Email a comprador.uno el " & Today.ToString("dd/MM/yyyy"), nota)

@@ -218,9 +218,9 @@ Public Class CorreoTests
 
                 Dim correo = Application.OpenForms.OfType(Of Email)().Single()
                 Assert.Equal(remitente, correo.tb_para.Text)
-                correo.cb_asunto.SelectedValue = 2
-                Assert.Equal("Devolución factura factura", correo.tb_asunto.Text)
-                Assert.Equal("La factura factura no coincide con el importe del pedido. Motivo: Importe incorrecto.", correo.tb_texto_por_defecto.Text)
+                correo.cb_asunto.SelectedValue = 1
+                Assert.Equal("Devolución factura factura - prueba", correo.tb_asunto.Text)
+                Assert.Equal("Les devolvemos la factura factura. Motivo: Falta pedido. Indiquen el número de pedido.", correo.tb_texto_por_defecto.Text)
                 correo.tb_concopia.Text = "otra@prueba.example"
                 correo.bt_anadir_concopia.PerformClick()
                 correo.bt_enviar.PerformClick()
@@ -236,10 +236,10 @@ Public Class CorreoTests
         Dim mensaje = enviados.Nuevos().Single()
         Assert.Equal(remitente, mensaje.To.Mailboxes.Single().Address)
         Assert.Equal({"contabilidad.proveedores@empresa.example", "otra@prueba.example"}, mensaje.Cc.Mailboxes.Select(Function(m) m.Address).OrderBy(Function(a) a))
-        Assert.Equal("Devolución factura factura", mensaje.Subject)
+        Assert.Equal("Devolución factura factura - prueba", mensaje.Subject)
         Assert.Equal(Md5(pdf) & "_factura.pdf", mensaje.Attachments.OfType(Of MimeKit.MimePart)().Single().FileName)
-        Assert.Contains("Motivo: Importe incorrecto.", mensaje.HtmlBody)
-        Assert.Equal(1, CInt(BD.Valor("SELECT enviado FROM lanrato_respuesta_email WHERE para = @p0 AND id_motivo = 2", remitente)))
+        Assert.Contains("Motivo: Falta pedido.", mensaje.HtmlBody)
+        Assert.Equal(1, CInt(BD.Valor("SELECT enviado FROM lanrato_respuesta_email WHERE para = @p0 AND id_motivo = 1", remitente)))
         ' The returned invoice is marked on SQL Server (templates 110) and in its QDOC file (111).
         Assert.Equal("Incontabilizable|Devuelta|" & Today.ToString("yyyy-MM-dd"), CStr(Sage.Valor("SELECT CONCAT([ACCOUNTING$ACCOUNTINGSTATUS], '|', [WORKFLOW$WFDOCUMENTSTATE], '|', [CUSTOM$DATE01P]) FROM [CuentaCliente_19593].[dbo].[GENERAL_INDEX] WHERE [ID_GENERAL_INDEX] = 9001")))
         Assert.StartsWith("FCT. ", CStr(Sage.Valor("SELECT [CUSTOM$VARCHAR04P] FROM [CuentaCliente_19593].[dbo].[GENERAL_INDEX] WHERE [ID_GENERAL_INDEX] = 9001")))
