@@ -78,10 +78,9 @@ Module Fichas
     End Function
 
     ''' <summary>COLMETADATA: INTN(8), FLTN(8), DECIMALN(38, scale), DATETIMN(8) or NVARCHAR(MAX), all nullable.</summary>
-    Public Function Columnas(lector As MySqlDataReader) As Byte()
+    Public Function Columnas(lector As MySqlDataReader, esquema As ObjectModel.ReadOnlyCollection(Of Data.Common.DbColumn)) As Byte()
         Dim c As New List(Of Byte) From {&H81}
         c.AddRange(BitConverter.GetBytes(CUShort(lector.FieldCount)))
-        Dim esquema = lector.GetColumnSchema()
         For i = 0 To lector.FieldCount - 1
             c.AddRange({0, 0, 0, 0, 1, 0})
             Select Case ClaseDe(lector.GetFieldType(i))
@@ -98,9 +97,8 @@ Module Fichas
         Return c.ToArray()
     End Function
 
-    Public Function Fila(lector As MySqlDataReader) As Byte()
+    Public Function Fila(lector As MySqlDataReader, esquema As ObjectModel.ReadOnlyCollection(Of Data.Common.DbColumn)) As Byte()
         Dim c As New List(Of Byte) From {&HD1}
-        Dim esquema = lector.GetColumnSchema()
         For i = 0 To lector.FieldCount - 1
             Dim clase = ClaseDe(lector.GetFieldType(i))
             Dim nulo = lector.IsDBNull(i)
