@@ -80,4 +80,9 @@ Public Module Sage
             Return New System.Data.SqlClient.SqlCommand(sql, cnx.conexion_sage).ExecuteScalar()
         End Using
     End Function
+
+    ''' <summary>A delivery note of the accounting package as "SuFacturaNo|DocumentoConta|StatusFacturado".</summary>
+    Public Function Albaran(id As String) As String
+        Return CStr(Valor("SELECT CONCAT([SuFacturaNo], '|', [DocumentoConta], '|', [StatusFacturado]) FROM [Logic].[dbo].[CabeceraAlbaranProveedor] WHERE [IdAlbaranPro] = '" & id & "'"))
+    End Function
 End Module

@@ -37,7 +37,7 @@ Public Class CompradoresTests
                 Dim pedidos = Rejilla(casar, "dtg_pedidos_albaranes_sage")
                 pedidos.ClearSelection()
                 pedidos.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells("NumeroPedido").Value) = "5001").Selected = True
-                Call New Funciones(Nothing, "1001").ObtenerControles(Of Button)(casar).Single(Function(b) b.Name = "bt_comprador_responsable").PerformClick()
+                Control(Of Button)(casar, "bt_comprador_responsable").PerformClick()
 
                 Dim correo = Application.OpenForms.OfType(Of Email_compradores)().Single()
                 Assert.Equal("comprador.uno@empresa.example", correo.tb_para.Text)

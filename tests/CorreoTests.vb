@@ -145,8 +145,7 @@ Public Class CorreoTests
                 Dim ficheros = Rejilla(ventana, "dtg_ficheros")
                 Dim fila = FilasDelRemitente(ficheros).Single()
 
-                ficheros.GetType().GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
-                    Invoke(ficheros, {New DataGridViewCellEventArgs(fila.Cells("nombre_file").ColumnIndex, fila.Index)})
+                Pulsar(ficheros, "CellClick", "nombre_file", fila.Index)
 
                 Assert.Empty(d.Tomar())
                 Assert.Equal("Documento abierto con la aplicación predeterminada de Windows.", ventana.Gb_visor.Controls.OfType(Of Label)().Single().Text)

@@ -25,10 +25,6 @@ Public Class MatchingBillsTests
         Return Application.OpenForms.OfType(Of Matching_bills)().Single()
     End Function
 
-    Private Shared Function Control(Of T As Control)(ventana As Form, nombre As String) As T
-        Return New Funciones(Nothing, "1001").ObtenerControles(Of T)(ventana).First(Function(c) c.Name = nombre)
-    End Function
-
     Private Shared Function Fila(g As DataGridView, columna As String, valor As String) As Integer
         Return g.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells(columna).Value) = valor).Index
     End Function
@@ -88,7 +84,7 @@ Public Class MatchingBillsTests
                 Assert.Equal({"Correcto"}, d.Tomar())
             End Sub)
         Assert.Equal("PEDIDO 5001|PRY001", CStr(Sage.Valor("SELECT CONCAT([ACCOUNTING$DOCUMENTDESCRIPTION], '|', [INVOICEHEADER$ANALYTIC03]) FROM [CuentaCliente_19593].[dbo].[GENERAL_INDEX] WHERE [ID_GENERAL_INDEX] = 501")))
-        Assert.Equal("F-2026-001|260001|-1", CStr(Sage.Valor("SELECT CONCAT([SuFacturaNo], '|', [DocumentoConta], '|', [StatusFacturado]) FROM [Logic].[dbo].[CabeceraAlbaranProveedor] WHERE [IdAlbaranPro] = 'ALB-6001'")))
+        Assert.Equal("F-2026-001|260001|-1", Sage.Albaran("ALB-6001"))
         Assert.Contains("<Analytic03>PRY001</Analytic03>", File.ReadAllText(Qdoc))
         Assert.Equal(2L, CLng(BD.Valor("SELECT COUNT(*) FROM lanrato_matching_bills_updates_ejecutados WHERE e_crear = 1001 AND resultado = 'correcto'")))
     End Sub
@@ -119,8 +115,8 @@ Public Class MatchingBillsTests
         Finally
             File.Delete(libro)
         End Try
-        For Each albaran In {"ALB-6001", "ALB-6003"}
-            Assert.Equal("F-2026-001|260001|-1", CStr(Sage.Valor("SELECT CONCAT([SuFacturaNo], '|', [DocumentoConta], '|', [StatusFacturado]) FROM [Logic].[dbo].[CabeceraAlbaranProveedor] WHERE [IdAlbaranPro] = '" & albaran & "'")))
+        For Each id_albaran In {"ALB-6001", "ALB-6003"}
+            Assert.Equal("F-2026-001|260001|-1", Sage.Albaran(id_albaran))
         Next
         Assert.Equal("PEDIDO 5001-5009|PRY009", CStr(Sage.Valor("SELECT CONCAT([ACCOUNTING$DOCUMENTDESCRIPTION], '|', [INVOICEHEADER$ANALYTIC03]) FROM [CuentaCliente_19593].[dbo].[GENERAL_INDEX] WHERE [ID_GENERAL_INDEX] = 501")))
         Assert.Contains("<Analytic03>PRY009</Analytic03>", File.ReadAllText(Qdoc))

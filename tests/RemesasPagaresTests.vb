@@ -18,14 +18,13 @@ Public Class RemesasPagaresTests
 
     ''' <summary>Picks the kind (0 pagaré, 1 transfer, 2 confirming) and types its start number or date.</summary>
     Private Shared Sub Elegir(ventana As Remesas_Pagares, tipo As Integer, valor As Object)
-        Dim f As New Funciones(Nothing, "1001")
         Select Case tipo
             Case 0
                 ventana.rb_pagare.Checked = True
-                f.ObtenerControles(Of TextBox)(ventana.tlp_valor_inicial).Single(Function(t) t.Name = "tb_n_pagare").Text = CStr(valor)
+                Control(Of TextBox)(ventana.tlp_valor_inicial, "tb_n_pagare").Text = CStr(valor)
             Case Else
                 If tipo = 1 Then ventana.rb_transferencia.Checked = True Else ventana.rb_confirming.Checked = True
-                f.ObtenerControles(Of DateTimePicker)(ventana.tlp_valor_inicial).Single(Function(t) t.Name = "dtp_fecha_trasferencia").Value = CDate(valor)
+                Control(Of DateTimePicker)(ventana.tlp_valor_inicial, "dtp_fecha_trasferencia").Value = CDate(valor)
         End Select
     End Sub
 

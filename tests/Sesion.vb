@@ -18,9 +18,14 @@ Public Module Sesion
         Return Application.OpenForms.OfType(Of Mail_Files)().Last()
     End Function
 
-    ''' <summary>The first grid of that name inside a control.</summary>
+    ''' <summary>The control of that type and name inside a container (the program finds its controls by name).</summary>
+    Public Function Control(Of T As Control)(contenedor As Control, nombre As String) As T
+        Return New Funciones(Nothing, "1001").ObtenerControles(Of T)(contenedor).Single(Function(c) c.Name = nombre)
+    End Function
+
+    ''' <summary>The grid of that name inside a control.</summary>
     Public Function Rejilla(contenedor As Control, nombre As String) As DataGridView
-        Return New Funciones(Nothing, "1001").ObtenerControles(Of DataGridView)(contenedor).First(Function(g) g.Name = nombre)
+        Return Control(Of DataGridView)(contenedor, nombre)
     End Function
 
     ''' <summary>A left click of the mouse on a control, through its window messages as the X server sends them.</summary>

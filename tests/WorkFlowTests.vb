@@ -46,7 +46,7 @@ Public Class WorkFlowTests
                 Dim lista = Facturas(ventana, "Compras")
                 Assert.Equal({"ALB-6001", "ALB-6003"}, lista.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("IdAlbaranPro").Value)).OrderBy(Function(a) a))
                 Pulsar(lista, "CellClick", "REF", 0)
-                Dim resumen = New Funciones(Nothing, "1001").ObtenerControles(Of GroupBox)(ventana).Single(Function(g) g.Name = "gb_resumen_ref_duplicada")
+                Dim resumen = Control(Of GroupBox)(ventana, "gb_resumen_ref_duplicada")
                 Dim cifras = New Funciones(Nothing, "1001").ObtenerControles(Of TextBox)(resumen).Select(Function(t) t.Text).ToList()
                 Assert.Contains(CDec(1000).ToString("N2"), cifras)
                 Assert.Contains(CDec(1210).ToString("N2"), cifras)
@@ -63,11 +63,11 @@ Public Class WorkFlowTests
                 For Each fila As DataGridViewRow In lista.Rows
                     fila.Selected = True
                 Next
-                Call New Funciones(Nothing, "1001").ObtenerControles(Of Button)(ventana).Single(Function(b) b.Name = "bt_matching").PerformClick()
+                Control(Of Button)(ventana, "bt_matching").PerformClick()
                 Assert.Equal({"Correcto"}, d.Tomar())
             End Sub)
-        For Each albaran In {"ALB-6001", "ALB-6003"}
-            Assert.Equal("F-2026-001|R-1001|-1", CStr(Sage.Valor("SELECT CONCAT([SuFacturaNo], '|', [DocumentoConta], '|', [StatusFacturado]) FROM [Logic].[dbo].[CabeceraAlbaranProveedor] WHERE [IdAlbaranPro] = '" & albaran & "'")))
+        For Each id_albaran In {"ALB-6001", "ALB-6003"}
+            Assert.Equal("F-2026-001|R-1001|-1", Sage.Albaran(id_albaran))
         Next
         Assert.Equal(0L, CLng(Sage.Valor("SELECT COUNT(*) FROM [Logic].[dbo].[CabeceraAlbaranProveedor] WHERE [IdAlbaranPro] = 'ALB-6002' AND [StatusFacturado] <> 0")))
         Assert.Equal(2L, CLng(BD.Valor("SELECT COUNT(*) FROM lanrato_matching_bills_updates_ejecutados WHERE e_crear = 1001 AND resultado = 'correcto' AND sql_ LIKE '%CabeceraAlbaranProveedor%'")))
