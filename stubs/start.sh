@@ -104,12 +104,13 @@ xdg-mime default mupdf.desktop application/pdf
 # Demo folders named by lanrato_configuracion (MONO_IOMAP=all maps the backslashes).
 mkdir -p /srv/bralatro/previsualizar /srv/bralatro/historicos "/srv/bralatro/facturas/$(date +%Y)"
 # QDOC files of the demo documents, in the historic folder and under the document share.
-for doc_numero in DOC0501:F-2026-001 DOC0502:77; do
-  doc=${doc_numero%%:*}; numero=${doc_numero#*:}
+# Each carries the number and date of its lanrato.GENERAL_INDEX row.
+for doc_numero_fecha in "DOC0501 F-2026-001 02/11/2026" "DOC0502 77 03/11/2026"; do
+  read -r doc numero fecha <<< "$doc_numero_fecha"
   for base in /srv/bralatro/historicos /srv-documentos.example/Quantyca/Repositorio/Repositories/CuentaCliente_19593/Documents; do
-    if [ ! -f "$base/$doc/$doc.QDOC" ]; then
+    if ! grep -qs '<InvoiceDate>' "$base/$doc/$doc.QDOC"; then
       mkdir -p "$base/$doc"
-      printf '%s\r' '<?xml version="1.0" encoding="utf-8"?>' "<Document><Id>$doc</Id><Header><InvoiceNumber>$numero</InvoiceNumber><State01>No contabilizado</State01><Analytic03></Analytic03><Varchar04P></Varchar04P><Varchar06P></Varchar06P><AccountingStatus>Processing</AccountingStatus></Header></Document>" > "$base/$doc/$doc.QDOC"
+      printf '%s\r' '<?xml version="1.0" encoding="utf-8"?>' "<Document><Id>$doc</Id><Header><InvoiceNumber>$numero</InvoiceNumber><InvoiceDate>$fecha</InvoiceDate><State01>No contabilizado</State01><Analytic03></Analytic03><Varchar04P></Varchar04P><Varchar06P></Varchar06P><AccountingStatus>Processing</AccountingStatus></Header></Document>" > "$base/$doc/$doc.QDOC"
     fi
   done
 done

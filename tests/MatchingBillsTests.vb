@@ -145,5 +145,6 @@ Public Class MatchingBillsTests
         Assert.Equal("F-2026-001B|Fra. F-2026-001B * SUMINISTROS NORTE |05/11/2026", CStr(Sage.Valor("SELECT CONCAT([INVOICEHEADER$INVOICENUMBER], '|', [INVOICEHEADER$INVOICECONCEPTO], '|', [INVOICEHEADER$INVOICEDATE]) FROM [CuentaCliente_19593].[dbo].[GENERAL_INDEX] WHERE [ID_GENERAL_INDEX] = 501")))
         Assert.Equal("F-2026-001B|05/11/2026|05/11/2026", CStr(Sage.Valor("SELECT CONCAT([NUMFACTURA], '|', [FECHA], '|', [FECHA_EX]) FROM [Lanrato_19593].[dbo].[CMT_ASIENTO] WHERE [GUID_EFF2] = 'DOC0501'")))
         Assert.Contains("<InvoiceNumber>F-2026-001B</InvoiceNumber>", File.ReadAllText(QdocRepositorio))
+        Assert.Contains("<InvoiceDate>05/11/2026</InvoiceDate>", File.ReadAllText(QdocRepositorio))
     End Sub
 End Class
