@@ -90,7 +90,7 @@ End Sub
             conta_fila = 1
             conta_columna = 0
             Dim adjunto_añadido As New Label
-            adjunto_añadido = fn.crear_cuadro_herramienta(4, factura, factura, conta_fila & "_" & conta_columna, 1)
+            adjunto_añadido = fn.crear_cuadro_herramienta(4, nombre_file, factura, conta_fila & "_" & conta_columna, 1)
             adjunto_añadido.BorderStyle = BorderStyle.Fixed3D
             AddHandler adjunto_añadido.DoubleClick, AddressOf eliminar_adjunto
             Me.tlp_adjuntar_doc.Controls.Add(adjunto_añadido, conta_fila, conta_columna)

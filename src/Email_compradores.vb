@@ -115,7 +115,7 @@ WHERE p.NumeroPedido = '" & dt_factura_devuelta.Rows(0)("NumeroPedido").ToString
 
             ' Any later add or removal rebuilds the labels from nombre_corto, so this label then
             ' shows nombre_file instead of the invoice number.
-            af = f.crear_cuadro_herramienta(4, factura, factura, cont_1 & "_" & cont_2, 1)
+            af = f.crear_cuadro_herramienta(4, nombre_file, factura, cont_1 & "_" & cont_2, 1)
             af.BorderStyle = BorderStyle.Fixed3D
             AddHandler af.DoubleClick, AddressOf eliminar_adjunto
             tlp_adjuntar_doc.Controls.Add(af, cont_1, cont_2)

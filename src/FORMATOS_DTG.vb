@@ -632,12 +632,15 @@ Public Class Formatos_dtg
                         txt_ficheros = CType(ctr, TextBox)
                     End If
                 Next
-                ' The clicked row still reads False at this point, so it is counted ahead. With
-                ' two rows already ticked, ticking a third gives 1 + 2 = 3.
+                ' The clicked row still holds its old value at this point, so it is counted
+                ' ahead: with two rows already ticked, ticking a third gives 1 + 2 = 3, and
+                ' unticking one of three gives -1 + 3 = 2.
                 Dim fila_importar As Integer = 0
                 'si el check sobre el que clicamos aún no está marcado, se cuenta
                 If dgv.Rows(e.RowIndex).Cells("Importar").Value = False Then
                     fila_importar = 1
+                Else
+                    fila_importar = -1
                 End If
                 For Each dgvr As DataGridViewRow In dgv.Rows
                     If dgvr.Cells("importar").Value = True Then

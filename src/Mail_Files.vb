@@ -511,6 +511,7 @@ Public Class Mail_Files
                 AddHandler dtg.DataBindingComplete, AddressOf fdtg.dgv_DataBindingComplete_ocultar_id
                 AddHandler dtg.CellClick, AddressOf fdtg.dgv_seleccionar_files
                 AddHandler dtg.CellClick, AddressOf fdtg.crear_dtg_checkcolum
+                AddHandler dtg.CellClick, AddressOf fdtg.contar_seleccioados
 
             Case 2
                 AddHandler dtg.DataBindingComplete, AddressOf fdtg.dgv_DataBindingComplete_solo_alternar_color_filas

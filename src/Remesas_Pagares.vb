@@ -171,7 +171,7 @@ Public Class Remesas_Pagares
 SuFacturaNo, CodigoClienteProveedor FROM `murano`.murano_CarteraEfectos WHERE Prevision = 'P' AND CodigoEmpresa = 1001 AND ControlTalones = 0 AND NumEfectoAgrupacion_ IN 
 (SELECT NumEfectoAgrupacion_ FROM `murano`.murano_CarteraEfectos WHERE NumeroTalon >= " & valor_inicial & cadena_vencimientos & ") GROUP BY SuFacturaNo),
 p as (SELECT DISTINCT p.CodigoProveedor, p.CifDni, p.RazonSocial, up.e_mail, p.Domicilio As Domicilio1, p.CodigoPostal As CodigoPostal1, p.Municipio As Municipio1, p.Provincia AS Provincia1 
-FROM `murano`.murano_Proveedores As p LEFT JOIN lanrato_proveedores As up On up.cif=p.CifDni WHERE p.CodigoEmpresa = 1001)
+FROM `murano`.murano_Proveedores As p LEFT JOIN lanrato_proveedores As up On up.cif=p.CifDni AND up.f_eliminar IS NULL WHERE p.CodigoEmpresa = 1001)
 SELECT DISTINCT
 p.CifDni,
 p.RazonSocial,

@@ -74,6 +74,31 @@ Public Class CorreoTests
     End Sub
 
     <Fact>
+    Public Sub ticking_and_unticking_a_mail_updates_the_selection_counters()
+        buzon.Entregar(remitente, Tuple.Create("factura.pdf", pdf), Tuple.Create("datos.dat", Encoding.ASCII.GetBytes("1;2")))
+        Dialogos.Probar(
+            Sub(d)
+                Dim ventana = Principal()
+                ventana.bt_previsualizar.PerformClick()
+                Dim correos = Rejilla(ventana, "dtg_email")
+                Dim ficheros = Rejilla(ventana, "dtg_ficheros")
+                Dim fila = FilasDelRemitente(correos).Single()
+                Dim contadores = Function() Tuple.Create(ventana.tb_email_seleccionados.Text, ventana.tb_ficheros_seleccionados.Text)
+                ' The user brings the row's importar box into view and clicks it, then clicks it again.
+                correos.CurrentCell = fila.Cells("importar")
+                Dim celda = correos.GetCellDisplayRectangle(correos.CurrentCell.ColumnIndex, fila.Index, False)
+                Clic(correos, celda.X + celda.Width \ 2, celda.Y + celda.Height \ 2)
+                Assert.Equal(False, fila.Cells("importar").EditedFormattedValue)
+                Assert.Equal(Tuple.Create(CStr(correos.RowCount - 1), CStr(ficheros.RowCount - 2)), contadores())
+
+                Threading.Thread.Sleep(SystemInformation.DoubleClickTime + 100)
+                Clic(correos, celda.X + celda.Width \ 2, celda.Y + celda.Height \ 2)
+                Assert.Equal(True, fila.Cells("importar").EditedFormattedValue)
+                Assert.Equal(Tuple.Create(CStr(correos.RowCount), CStr(ficheros.RowCount)), contadores())
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub download_stores_ticked_messages_and_records_unticked_ones()
         buzon.Entregar(remitente, Tuple.Create("factura.pdf", pdf))
         Dialogos.Probar(
@@ -225,11 +250,10 @@ Public Class CorreoTests
                 correo.bt_enviar.PerformClick()
                 Assert.Equal({"Va a enviar un correo de devolución de factura, ¿Es correcto?", "Correcto", "Mensaje enviado correctamente."}, d.Tomar())
 
-                ' The first double-click redraws the label under the file's name; the next one removes it.
-                For vez = 1 To 2
-                    Dim adjunto = correo.tlp_adjuntar_doc.Controls.OfType(Of Label)().Single()
-                    adjunto.GetType().GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(adjunto, {EventArgs.Empty})
-                Next
+                ' One double-click on the invoice's label removes the attachment.
+                Dim adjunto = correo.tlp_adjuntar_doc.Controls.OfType(Of Label)().Single()
+                Assert.Equal("factura", adjunto.Text)
+                DobleClic(adjunto)
                 Assert.Empty(correo.tlp_adjuntar_doc.Controls.OfType(Of Label)())
             End Sub)
         Dim mensaje = enviados.Nuevos().Single()

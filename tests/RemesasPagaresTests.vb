@@ -93,6 +93,13 @@ Public Class RemesasPagaresTests
                 Assert.Equal({"Introduce los correos que deseas guardar en la base de datos.", "Se ha modificado el correo"}, d.Tomar())
                 Assert.Equal("nuevo.norte@prueba.example", BD.Valor("SELECT e_mail FROM lanrato_proveedores WHERE id_proveedor = 1"))
                 Assert.Equal("facturacion@norte.example", BD.Valor("SELECT e_mail FROM lanrato_proveedores WHERE cif = 'B11111111' AND f_eliminar IS NOT NULL ORDER BY id_proveedor DESC LIMIT 1"))
+
+                ' The history copy of the supplier does not list its pagaré twice.
+                ventana.bt_filtro_pagares_sage.PerformClick()
+                d.Tomar()
+                Dim pagares = Rejilla(ventana.gb_pagares, "dtg_pagares")
+                Assert.Equal({"5001", "5002"}, Columna(pagares, "NumeroTalon").OrderBy(Function(t) t))
+                Assert.Equal({"nuevo.norte@prueba.example"}, pagares.Rows.Cast(Of DataGridViewRow)().Where(Function(r) CStr(r.Cells("CifDni").Value) = "B11111111").Select(Function(r) CStr(r.Cells("E_mail").Value)))
             End Sub)
     End Sub
 
@@ -121,7 +128,7 @@ Public Class RemesasPagaresTests
         Dim mensajes = enviados.Nuevos()
         Assert.Equal({"facturacion@norte.example", "pedidos@este.example"}, mensajes.Select(Function(m) m.To.Mailboxes.Single().Address))
         Assert.Equal("Pagarés enviados", mensajes(0).Subject)
-        Assert.Contains(" Con fecha " & Today.ToShortDateString & " se han enviado los pagarés", mensajes(0).HtmlBody)
+        Assert.Contains(" Con fecha " & Today.ToString("dd/MM/yyyy") & " se han enviado los pagarés", mensajes(0).HtmlBody)
         Assert.Contains(">5001</td>", mensajes(0).HtmlBody)
         Assert.Contains(">F-2026-001</td>", mensajes(0).HtmlBody)
         Assert.Equal("Abono Factura por Confirming", mensajes(1).Subject)

@@ -28,13 +28,18 @@ Public Module Sesion
         Return Control(Of DataGridView)(contenedor, nombre)
     End Function
 
-    ''' <summary>A left click of the mouse on a control, through its window messages as the X server sends them.</summary>
-    Public Sub Clic(c As Control)
+    ''' <summary>A left click of the mouse on a control (at x, y inside it), through its window messages as the X server sends them.</summary>
+    Public Sub Clic(c As Control, Optional x As Integer = 5, Optional y As Integer = 5)
         Dim procedimiento = GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
         For Each mensaje In {&H201, &H202}
-            Dim m = Message.Create(c.Handle, mensaje, New IntPtr(If(mensaje = &H201, 1, 0)), New IntPtr(5 + (5 << 16)))
+            Dim m = Message.Create(c.Handle, mensaje, New IntPtr(If(mensaje = &H201, 1, 0)), New IntPtr(x + (y << 16)))
             procedimiento.Invoke(c, {m})
         Next
+    End Sub
+
+    ''' <summary>A double-click on a control, as its DoubleClick event.</summary>
+    Public Sub DobleClic(c As Control)
+        c.GetType().GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
     End Sub
 
     ''' <summary>Raises a grid's cell event as a click of the user does.</summary>
