@@ -90,7 +90,7 @@ Public Class Clase_VisorPDF
                 Dim missing As System.Object
 
                 filename = ruta & fichero
-                Dim objDoc As New Word.Document
+                Dim objDoc As Word.Document
                 Dim objApp As New Word.ApplicationClass
                 missing = System.Reflection.Missing.Value
                 Dim objDocs As Word.Documents
@@ -101,6 +101,7 @@ Public Class Clase_VisorPDF
                 dataClipboard = Clipboard.GetDataObject()
                 rtb.Rtf = dataClipboard.GetData(DataFormats.Rtf).ToString
                 objDoc.Close()
+                objApp.Quit()
             Case "htm", "html"
             Case "bin"
                 AbrirConVisorPredeterminado(ruta & fichero)
@@ -161,7 +162,7 @@ Public Class Clase_VisorPDF
                 Dim missing As System.Object
 
                 filename = ruta_origen & fichero
-                Dim objDoc As New Word.Document
+                Dim objDoc As Word.Document
                 Dim objApp As New Word.ApplicationClass
                 missing = System.Reflection.Missing.Value
                 Dim objDocs As Word.Documents
@@ -172,6 +173,7 @@ Public Class Clase_VisorPDF
                 dataClipboard = Clipboard.GetDataObject()
                 rtb.Rtf = dataClipboard.GetData(DataFormats.Rtf).ToString
                 objDoc.Close()
+                objApp.Quit()
             Case "htm", "html"
         End Select
 

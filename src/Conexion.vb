@@ -62,11 +62,11 @@ Public Class Conexion
 
     Function ultimo_id(ByVal tabla As String) As Long
         Dim result As Long
-        Dim cmd As MySqlConnector.MySqlCommand = montadorSentencia("select auto_increment from information_schema.tables where TABLE_SCHEMA='intranet' and TABLE_NAME=@tabla")
-        cmd.Parameters.AddWithValue("@tabla", If(tabla, ""))
+        ' The id of the last insert made on this connection.
+        Dim cmd As MySqlConnector.MySqlCommand = montadorSentencia("SELECT LAST_INSERT_ID()")
         Dim dato As MySqlConnector.MySqlDataReader = cmd.ExecuteReader
         While dato.Read
-            result = Long.Parse(dato.Item("auto_increment")) - 1
+            result = Long.Parse(dato.Item(0))
             Exit While
         End While
         dato.Close()

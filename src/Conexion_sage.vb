@@ -59,11 +59,11 @@ Public Class Conexion_sage
 
     Function ultimo_id(ByVal tabla As String) As Long
         Dim result As Long
-        Dim cmd As SqlCommand = montadorSentencia("select auto_increment from information_schema.tables where TABLE_SCHEMA='intranet' and TABLE_NAME=@tabla")
+        Dim cmd As SqlCommand = montadorSentencia("SELECT IDENT_CURRENT(@tabla)")
         cmd.Parameters.AddWithValue("@tabla", If(tabla, ""))
         Dim dato As SqlDataReader = cmd.ExecuteReader
         While dato.Read
-            result = Long.Parse(dato.Item("auto_increment")) - 1
+            result = Long.Parse(dato.Item(0))
             Exit While
         End While
         dato.Close()
@@ -72,7 +72,7 @@ Public Class Conexion_sage
 
     Function id_update(ByVal tabla As String, ByVal campo As String, ByVal id_union As Integer) As Long
         Dim result As Long
-        Dim dato As SqlDataReader = Me.consulta_sage("SELECT " & campo & " FROM " & tabla & " WHERE id_union = " & id_union & " ORDER BY lastmodified DESC LIMIT 1")
+        Dim dato As SqlDataReader = Me.consulta_sage("SELECT TOP 1 " & campo & " FROM " & tabla & " WHERE id_union = " & id_union & " ORDER BY lastmodified DESC")
         While dato.Read
             result = Long.Parse(dato.Item(campo))
             Exit While

@@ -114,7 +114,8 @@ Public Class Consultas
 
             oReader.Close()
         Catch ex As Exception
-            Me.ejecutar_insert("INSERT INTO cptcn_log (descripcion, ex, e_crear, f_crear) VALUES ('" & sql.Replace("'", """") & "', '" & ex.Message.Replace("'", """") & "', " & _auth_id & ", Now())")
+            ' A failing log insert is not logged again, or it would call itself without end.
+            If Not sql.StartsWith("INSERT INTO cptcn_log") Then Me.ejecutar_insert("INSERT INTO cptcn_log (descripcion, ex, e_crear, f_crear) VALUES ('" & sql.Replace("'", """") & "', '" & ex.Message.Replace("'", """") & "', " & _auth_id & ", Now())")
 
         Finally
             cnx.cerrarConexion()
@@ -277,8 +278,7 @@ Public Class Consultas
 
             Try
                 sql = "UPDATE " & tabla & " SET " & campos_upd & " WHERE " & campo_id & " = " & id
-                ejecutar_update(sql)
-                salida = id
+                If ejecutar_update(sql) = 1 Then salida = id
             Catch ex As Exception
                 MsgBox("Excepcion: " & ex.Message)
                 Me.ejecutar_insert("INSERT INTO cptcn_log (descripcion, ex, e_crear, f_crear) VALUES ('" & sql.Replace("'", """") & "', '" & ex.Message.Replace("'", """") & "', " & _auth_id & ", Now())")
@@ -345,12 +345,13 @@ Public Class Consultas
                 sql = "INSERT INTO " & tabla & " (" & campos_t & ") SELECT " & campos_t & " FROM " & tabla & " WHERE " & campo_id & " = " & id
 
                 Dim idinsert As Integer = ejecutar_insert(sql)
+                ' Without its history copy the original is left as it was.
+                If idinsert <= 0 Then Return 0
                 sql = "UPDATE " & tabla & " SET f_eliminar = Now(), e_eliminar = " & Me._auth_id & " WHERE " & campo_id & " = " & idinsert
                 ejecutar_update(sql)
 
                 sql = "UPDATE " & tabla & " SET " & campos_upd & " WHERE " & campo_id & " = " & id
-                ejecutar_update(sql)
-                salida = id
+                If ejecutar_update(sql) = 1 Then salida = id
             Catch ex As Exception
                 MsgBox("Excepcion: " & ex.Message)
                 Me.ejecutar_insert("INSERT INTO cptcn_log (descripcion, ex, e_crear, f_crear) VALUES ('" & sql.Replace("'", """") & "', '" & ex.Message.Replace("'", """") & "', " & _auth_id & ", Now())")
@@ -435,7 +436,7 @@ Public Class Consultas
 
                     If insert_update = "update" Then
                         For Each row_vbu As DictionaryEntry In vbu
-                            If row_vbu.Key = campo AndAlso Not (row_vbu.Value = "") Then
+                            If row_vbu.Key = campo Then
 
                                 If convertir_dato(row_vbu.Value, tipo) = new_ Then
                                     difi.Add("cambio", "False")
@@ -477,7 +478,7 @@ Public Class Consultas
                 Case "decimal"
                     valor = valor.Replace(",", ".")
                 Case "double"
-                    valor = valor
+                    valor = valor.Replace(",", ".")
                 Case "enum"
                     valor = "'" & valor & "'"
                 Case "float"
@@ -493,9 +494,9 @@ Public Class Consultas
                 Case "blob"
                     valor = "'" & valor & "'"
                 Case "timestamp"
-                    valor = "'" & CDate(valor).ToString("yyyy-MM-dd") & "'"
+                    valor = "'" & CDate(valor).ToString("yyyy-MM-dd HH:mm:ss") & "'"
                 Case "time"
-                    valor = "'" & CDate(valor).ToString("yyyy-MM-dd") & "'"
+                    valor = "'" & CDate(valor).ToString("HH:mm:ss") & "'"
                 Case "date"
                     valor = "'" & CDate(valor).ToString("yyyy-MM-dd") & "'"
                 Case "datetime"

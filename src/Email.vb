@@ -402,7 +402,7 @@ fin:
             If search_fichero.Contains("<AccountingStatus>") Then
                 search_fichero = "<AccountingStatus>Processing</AccountingStatus>"
             End If
-            Dim reemplazo_fichero As String = fila("valor_inicio_fichero_qdoc") & fila("campo_origen_programa").ToString.Replace("@causa", causa).Replace("@incontabilizable", valor_incontabilizable).Replace("@fecha", FormatDateTime(fecha_actual, DateFormat.ShortDate)).Replace("@devuelta", valor_devuelta).Replace("<br>", "") & fila("valor_fin_fichero_qdoc")
+            Dim reemplazo_fichero As String = fila("valor_inicio_fichero_qdoc") & fila("campo_origen_programa").ToString.Replace("@causa", System.Security.SecurityElement.Escape(causa.Replace("<br>", ""))).Replace("@incontabilizable", valor_incontabilizable).Replace("@fecha", FormatDateTime(fecha_actual, DateFormat.ShortDate)).Replace("@devuelta", valor_devuelta).Replace("<br>", "") & fila("valor_fin_fichero_qdoc")
             reemplazo_fichero = reemplazo_fichero.Replace(vbNewLine, "").Replace(vbLf, "").Replace(vbCr, "")
             Try
                 If File.Exists(ruta_fichero & nombre_fichero) Then
@@ -430,18 +430,18 @@ fin:
                         End If
                         conta_ = conta_ + 1
                     End If
-                    Dim writer As StreamWriter
-                    writer = File.AppendText(ruta_fichero & nombre_fichero_temp)
-                    writer.Write(contenido)
-                    writer.Flush()
-                    writer.Close()
+                    Using writer As StreamWriter = File.CreateText(ruta_fichero & nombre_fichero_temp)
+                        writer.Write(contenido)
+                        writer.Flush()
+                        writer.Close()
+                    End Using
                     'Eliminar archivo
                     My.Computer.FileSystem.DeleteFile(ruta_fichero & nombre_fichero)
                     'Renombrar archivo
                     My.Computer.FileSystem.RenameFile(ruta_fichero & nombre_fichero_temp, nombre_fichero)
                 End If
             Catch ex As Exception
-
+                resultado_update = "error_" & ex.Message & " - " & resultado_update
             End Try
         Next
         If resultado_update.Length = 0 Then

@@ -23,7 +23,7 @@ Public Class Email_compradores
     End Sub
     Public Sub New(_auth_id As String, id_acceso As String, permisos As ArrayList)
         ' This call is required by the designer.
-
+        InitializeComponent()
         ' Add any initialization after the InitializeComponent() call.
         Me._auth_id = _auth_id
         Me._id_acceso = id_acceso
@@ -571,7 +571,7 @@ l_cancelar:
                     End If
 
                     'Vamos a sobreescribir el fichero con valor añadido
-                    Dim SW As StreamWriter = System.IO.File.AppendText(ruta & id_file_1)
+                    Dim SW As StreamWriter = System.IO.File.CreateText(ruta & id_file_1)
                     SW.Write(file_nuevo)
                     SW.Flush()
                     SW.Close()
@@ -583,6 +583,7 @@ l_cancelar:
                     My.Computer.FileSystem.RenameFile(ruta & id_file_1, id_file)
                 End If
             Catch ex As Exception
+                errores = "error_" & ex.Message & " - " & errores
             End Try
         Next
         If errores.Length = 0 Then errores = "Correcto"

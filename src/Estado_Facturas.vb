@@ -98,6 +98,7 @@ Public Class Estado_Facturas
         ' rely on the group box holding that single grid and take the first one they find.
         For Each dtg_recorrer In Funciones.ObtenerControles(Of DataGridView)(gb_proveedores)
             gb_proveedores.Controls.Remove(dtg_recorrer)
+            dtg_recorrer.Dispose()
             Exit For
         Next
         Dim dtg1 As New DataGridView
@@ -138,6 +139,7 @@ Public Class Estado_Facturas
         Dim dtg_recorrer As New DataGridView
         For Each dtg_recorrer In Funciones.ObtenerControles(Of DataGridView)(gb_proveedores)
             gb_proveedores.Controls.Remove(dtg_recorrer)
+            dtg_recorrer.Dispose()
             Exit For
         Next
         Dim dtg1 As New DataGridView
@@ -213,7 +215,7 @@ Public Class Estado_Facturas
         dgv_data = sender
         Dim selected As Integer = 0
         Dim ch As New DataGridViewCheckBoxCell
-        If TypeOf (dgv_data.Rows(e.RowIndex).Cells(e.ColumnIndex)) Is DataGridViewCheckBoxCell Then
+        If e.RowIndex >= 0 AndAlso TypeOf (dgv_data.Rows(e.RowIndex).Cells(e.ColumnIndex)) Is DataGridViewCheckBoxCell Then
             ch = dgv_data.Rows(e.RowIndex).Cells(e.ColumnIndex)
             For Each _row As Object In dgv_data.Rows
                 If _row.cells("enviar").value.ToString = "True" Then
@@ -466,19 +468,18 @@ Public Class Estado_Facturas
             For Each dtg_recorrer2 In Funciones.ObtenerControles(Of DataGridView)(gb_estado_facturas)
                 Exit For
             Next
-            ' While any row of the invoice grid is selected, every supplier in this loop gets that
-            ' grid's rows instead of its own query result, and the subject and text are asked for
-            ' again on each pass.
-            If dtg_recorrer2.SelectedRows.Count > 0 Then
+            ' While rows of the invoice grid are selected and the grid shows this supplier, it gets
+            ' those rows instead of its own query result, and the subject and text are asked for.
+            Dim filas_elegidas As Boolean = dtg_recorrer2.SelectedRows.Count > 0 AndAlso CStr(dtg_recorrer2.Tag) = cif
+            If filas_elegidas Then
                 dt.Clear()
                 dt = Funciones.ExportarDataGridViewADataTable(dtg_recorrer2, dt)
             End If
 
             'a la hora de enviar los correos, se anade un mensaje especifico diciendo si no contiene facturas en base a si ha introducido el filtro o no.
             Dim sin_facturas_ As String = ""
-            ' This note depends on whether the invoice grid on screen is empty, not on this
-            ' supplier's own query result.
-            If dtg_recorrer2.RowCount = 0 Then
+            ' This note depends on this supplier's own invoices.
+            If dt.Rows.Count = 0 Then
                 sin_facturas_ = " No hay registros pendientes de comunicar. "
             End If
 
@@ -500,7 +501,7 @@ Public Class Estado_Facturas
                                       + " Saludos.<br> "
 
 
-            If dtg_recorrer2.SelectedRows.Count > 0 Then
+            If filas_elegidas Then
                 asunto = InputBox("Introduce el aunto del correo",
                            "Comunicación al Proveedor")
                 ' InputBox returns an empty string on Cancel too, so Cancel is handled the same as
@@ -525,9 +526,9 @@ Public Class Estado_Facturas
             dt_respuesta.Rows.Add(asunto, respuesta, para, "contabilidad@empresa.example", "", codigo, _auth_id, Now)
 
             Funciones.insert_tabla(dt_respuesta, "lanrato_respuesta_email")
-            enviados += 1
+            If codigo = 1 Then enviados += 1
         Next
-        If codigo = 1 Then
+        If codigo = 1 And enviados = enviar_a Then
             MsgBox("Se han enviado correctamente " + enviados.ToString + " email, de un total de " + enviar_a.ToString + " marcados para enviar. Proceso terminado")
         Else
             MsgBox("Se ha producido un error al enviar alguno de los correos indicados. Proceso terminado")
@@ -612,6 +613,8 @@ LEFT JOIN ce ON ce.cruzar=gi.cruzar ORDER BY ref ASC;"
         Dim Funciones As New Funciones(_permisos, _auth_id)
         Dim dtg_estado_facturas As New DataGridView
         dtg_estado_facturas = sender
+        ' A double-click on a column header has no row.
+        If e.RowIndex < 0 Then Exit Sub
         Dim cif As String = dtg_estado_facturas.Rows(e.RowIndex).Cells("cif").Value
         Dim proveedor As String = dtg_estado_facturas.Rows(e.RowIndex).Cells("nombre").Value
         Dim desde As String = dtp_desde.Value.ToString("yyyy-MM-dd")
@@ -625,6 +628,8 @@ LEFT JOIN ce ON ce.cruzar=gi.cruzar ORDER BY ref ASC;"
         Next
         gb_estado_facturas.Controls.Remove(dtg_recorrer)
         dtg_recorrer = Funciones.crear_dtg("dtg_estado_facturas")
+        ' The grid keeps the cif of the supplier it shows, for the send.
+        dtg_recorrer.Tag = cif
         gb_estado_facturas.Controls.Add(dtg_recorrer)
         Call formato_dtg(3, dtg_recorrer)
 

@@ -129,7 +129,7 @@ Public Class Formatos_dtg
             For Each fila As DataGridViewRow In dgv.Rows
                 Dim z = fila.Index
                 ' Only the exact text "Anulado" gets the 8-point strikeout font.
-                If fila.Cells("Anulado").Value = "Anulado" Then
+                If Convert.ToString(fila.Cells("Anulado").Value) = "Anulado" Then
                     fila.DefaultCellStyle.Font = New Font(FontFamily.GenericSansSerif, 8, FontStyle.Strikeout)
                 End If
             Next
@@ -667,8 +667,8 @@ Public Class Formatos_dtg
     End Sub
     ''' <summary>
     ''' Fills three totals: all rows, rows whose from_limpio contains "@", and the rest. The last
-    ''' two always add up to the first. A null from_limpio throws and none of the three boxes is
-    ''' written.
+    ''' two always add up to the first. A null from_limpio counts with the rest; the new-row
+    ''' placeholder is not counted.
     ''' </summary>
     Sub dgv_DataBindingComplete_cuenta_pagares(sender As DataGridView, e As DataGridViewBindingCompleteEventArgs)
         Dim funciones As New Funciones(_permisos, _auth_id)
@@ -693,7 +693,8 @@ Public Class Formatos_dtg
         Try
             For Each dgvr As DataGridViewRow In dgv.Rows
                 fila = dgvr.Index
-                Dim texto_from As String = dgvr.Cells("from_limpio").Value
+                If dgvr.IsNewRow Then Continue For
+                Dim texto_from As String = Convert.ToString(dgvr.Cells("from_limpio").Value)
                 count_emails += 1
                 If texto_from.Contains("@") Then
                     count_from_email += 1

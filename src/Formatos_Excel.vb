@@ -65,9 +65,9 @@ Public Class Formatos_Excel
                 Else
                     comprobarUbycuo.Add("destino", "sage")
                     ticketsExcel.Add(comprobarUbycuo)
-                    ' This builds newest-first with a trailing dash. For order numbers A, B, C,
-                    ' the last row's value becomes "B-A-C".
-                    lineaAcumulada = nPedido & "-" & lineaAcumulada
+                    ' This builds in sheet order with a trailing dash. For order numbers A, B, C,
+                    ' the last row's value becomes "A-B-C".
+                    lineaAcumulada = lineaAcumulada & nPedido & "-"
                 End If
 
             Next

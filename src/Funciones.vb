@@ -321,7 +321,7 @@ Public Class Funciones
                     h_new.Add("new", nuevo)
                     If insert_update = "update" Then
                         For Each pair_vbu As DictionaryEntry In vbu
-                            If pair_vbu.Key = campo_tabla AndAlso Not pair_vbu.Value = "" Then
+                            If pair_vbu.Key = campo_tabla Then
                                 If convertir_dato(pair_vbu.Value, tipo_dato) = nuevo Then
                                     h_new.Add("cambio", "False")
                                     Exit For
@@ -366,7 +366,7 @@ Public Class Funciones
             Case "decimal"
                 Return valor.Replace(",", ".")
             Case "double"
-                Return valor
+                Return valor.Replace(",", ".")
             Case "enum"
                 Return "'" + valor + "'"
             Case "float"
@@ -382,9 +382,9 @@ Public Class Funciones
             Case "blob"
                 Return "'" + valor + "'"
             Case "timestamp"
-                Return "'" + CDate(valor).ToString("yyyy-MM-dd") + "'"
+                Return "'" + CDate(valor).ToString("yyyy-MM-dd HH:mm:ss") + "'"
             Case "time"
-                Return "'" + CDate(valor).ToString("yyyy-MM-dd") + "'"
+                Return "'" + CDate(valor).ToString("HH:mm:ss") + "'"
             Case "date"
                 Return "'" + CDate(valor).ToString("yyyy-MM-dd") + "'"
             Case "datetime"
@@ -563,7 +563,7 @@ WHERE u.f_eliminar IS NULL AND u.id_cuenta_mail_solvirel = " + CStr(id_cuenta_ma
         Dim from_txt As String = from_
         Dim str1 As String = "<"
         Dim str2 As String = ">"
-        If from_.Contains("<") = True Then
+        If from_.Contains("<") = True AndAlso from_.IndexOf(">") > from_.IndexOf("<") Then
             Dim pozpo As Integer = from_.IndexOf(str1) + 1
             Dim pozpo2 As Integer = from_.IndexOf(str2)
             from_txt = from_.Substring(pozpo, pozpo2 - pozpo)
@@ -734,7 +734,7 @@ WHERE u.f_eliminar IS NULL AND u.id_cuenta_mail_solvirel = " + CStr(id_cuenta_ma
                         Dim split() = path_file.Split("\")
                         Dim nombre_file = split(split.Count - 1)
                         Dim path_new = "C:\BralaTro\" + nombre_file
-                        System.IO.File.Copy(path_file, path_new)
+                        System.IO.File.Copy(path_file, path_new, True)
                         path_file = path_new
                     End If
                     Dim attachment = New Attachment(path_file)
@@ -754,12 +754,13 @@ WHERE u.f_eliminar IS NULL AND u.id_cuenta_mail_solvirel = " + CStr(id_cuenta_ma
             smtp.EnableSsl = True
             smtp.Send(email)
             enviado = 1
-            For Each ite In adjuntos
-                Dim adjuntered = New Attachment(ite)
+            For Each adjuntered In email.Attachments
                 adjuntered.Dispose()
             Next
 
             email.Attachments.Clear()
+            email.Dispose()
+            smtp.Dispose()
 
         Catch ex As Exception
             MsgBox("Excepcion: " + ex.Message)
@@ -834,7 +835,7 @@ WHERE u.f_eliminar IS NULL AND u.id_cuenta_mail_solvirel = " + CStr(id_cuenta_ma
             For Each dr As DataRow In dt.Rows
                 Dim col_data As String = ""
                 For Each c In dt.Columns
-                    col_data += "<td valign=top;border:solid windowtext 1.5pt;
+                    col_data += "<td valign=top style='border:solid windowtext 1.5pt;
   padding:0cm 5.4pt 0cm 5.4pt'>" + dr(c).ToString + "</td>" + vbCr
                 Next
                 ls_tr += col_data + vbCr + "</tr>" + vbCr + "<tr style='mso-yfti-irow:-1;mso-yfti-firstrow:yes;mso-yfti-lastfirstrow:yes'>" + vbCr

@@ -54,13 +54,14 @@ Public Class Mail_Files
 
         For Each fila In tabla_datos_solvirel.Rows
             cuenta_mail = fila("cuenta_mail_solvirel")
-            pass = fila("password")
+            pass = fila("password").ToString
             ruta_destino_ficheros = fila("ruta_destino_ficheros").Replace("yyyy", Int(Year(Now())))
             ruta_previsualizar = fila("ruta_previsualizar")
         Next
 
         pg.Minimum = 0
         Crear_directorio(ruta_previsualizar)
+        Crear_directorio(ruta_destino_ficheros)
 
     End Sub
     Private Sub Mail_Files_Closed(sender As Object, e As EventArgs) Handles MyBase.Closed
@@ -110,7 +111,7 @@ Public Class Mail_Files
         Dim lista_uids_importados As New List(Of String)
         lista_uids_importados = c.consulta_lista_string_campo_definido("SELECT cod_list_uid FROM lanrato_uids_email_descargados", "cod_list_uid")
 
-        pg.Maximum = collect_uids.Count - 1
+        pg.Maximum = Math.Max(collect_uids.Count - 1, 0)
 
         tlp_encabezado_mail.Controls.Add(pg, 3, 0)
         pg.BringToFront()
@@ -142,7 +143,7 @@ Public Class Mail_Files
                     Dim from As String = from_
                     Dim from_limpio_ As String = Path.GetFileName(f.normalizar_nombre_fichero(attachment.FileName.Replace("*", "_"), 1))
 
-                    If attachment.FileName.EndsWith(".pdf") Or attachment.FileName.EndsWith(".dat") Or attachment.FileName.EndsWith(".PDF") Then
+                    If attachment.FileName.EndsWith(".pdf") Or attachment.FileName.EndsWith(".dat") Or attachment.FileName.EndsWith(".PDF") Or attachment.FileName.EndsWith(".zip") Then
 
                         Dim lonitud_ruta = ruta_previsualizar_importados.Length
                         Dim longitud_fichero = from_limpio_.Length
@@ -213,26 +214,26 @@ Public Class Mail_Files
                                     Size = zip.Read(Buffer, 0, Buffer.Length)
                                     If Size <= 0 Then Exit Do
                                     archivo.Write(Buffer, 0, Size)
-                                    hash_file = f.CreateMD5Sum(Me.ruta_previsualizar & name)
-                                    System.IO.File.Delete(Me.ruta_previsualizar & name)
-
-                                    If Not f.existe_lanrato(hash_file) Then
-                                        archivo_completo.Write(Buffer, 0, Size)
-                                        Dim dt_files_zip As New DataTable
-
-                                        dt_files_zip.Columns.Add("hash_file")
-                                        dt_files_zip.Columns.Add("id_list_uid")
-                                        dt_files_zip.Columns.Add("nombre_file")
-                                        dt_files_zip.Columns.Add("e_crear")
-                                        dt_files_zip.Columns.Add("f_crear")
-
-                                        dt_files_zip.Rows.Add(hash_file, id_list_uid, name, _auth_id, Now)
-                                        Dim id_insert_zipfile = f.insert_tabla(dt_files_zip, "lanrato_uids_email_hash_files")
-                                    End If
-
+                                    archivo_completo.Write(Buffer, 0, Size)
                                 Loop
                                 archivo.Close()
                                 archivo_completo.Close()
+                                ' The whole entry is hashed once it is written and closed.
+                                hash_file = f.CreateMD5Sum(Me.ruta_previsualizar & name)
+                                System.IO.File.Delete(Me.ruta_previsualizar & name)
+
+                                If Not f.existe_lanrato(hash_file) Then
+                                    Dim dt_files_zip As New DataTable
+
+                                    dt_files_zip.Columns.Add("hash_file")
+                                    dt_files_zip.Columns.Add("id_list_uid")
+                                    dt_files_zip.Columns.Add("nombre_file")
+                                    dt_files_zip.Columns.Add("e_crear")
+                                    dt_files_zip.Columns.Add("f_crear")
+
+                                    dt_files_zip.Rows.Add(hash_file, id_list_uid, name, _auth_id, Now)
+                                    Dim id_insert_zipfile = f.insert_tabla(dt_files_zip, "lanrato_uids_email_hash_files")
+                                End If
                             Loop
                             zip.Close()
 
@@ -360,7 +361,7 @@ Public Class Mail_Files
         dt_ficheros.Columns.Add("from_")
         dt_ficheros.Columns.Add("nombre_file")
 
-        pg.Maximum = collect_uids.Count - 1
+        pg.Maximum = Math.Max(collect_uids.Count - 1, 0)
 
         tlp_encabezado_mail.Controls.Add(pg, 3, 0)
         pg.BringToFront()
@@ -852,12 +853,13 @@ Public Class Mail_Files
         If lista_uids_importables_seleccion_no.Count > 0 Then
             If MsgBox("Hay elementos no seleccionados, ¿desea continuar sin subir los elementos no seleccionados?", MsgBoxStyle.YesNoCancel) <> MsgBoxResult.Yes Then
                 MsgBox("Proceso cancelado")
+                client.Disconnect()
                 Exit Function
             End If
         End If
 
         Dim uid_mensaje As String = ""
-        pg.Maximum = lista_uids_importables.Count - 1
+        pg.Maximum = Math.Max(lista_uids_importables.Count - 1, 0)
         tlp_encabezado_mail.Controls.Add(pg, 3, 0)
         pg.BringToFront()
         pg.Width = 180
@@ -867,6 +869,8 @@ Public Class Mail_Files
         Dim hash_ As String
         For r As Int32 = 0 To (lista_uids_importables_seleccion_si.Count - 1)
             If Not lista_uids_importados.Contains(lista_uids_importables_seleccion_si(r)) Then
+                ' A message no longer on the server is left out.
+                _Message = Nothing
                 For i As Int32 = 0 To (collect_uids.Count - 1)
                     If lista_uids_importables_seleccion_si(r) = collect_uids(i) Then
 
@@ -876,6 +880,7 @@ Public Class Mail_Files
                         Exit For
                     End If
                 Next
+                If _Message Is Nothing Then Continue For
 
                 Dim from_ As String = _Message.Headers.From.ToString
                 Dim from_limpio As String = f.normalizar_nombre_fichero(f.from_limpio(from_), 0)
@@ -901,7 +906,7 @@ Public Class Mail_Files
                     Dim from As String = from_
                     Dim from_limpio_ As String = Path.GetFileName(f.normalizar_nombre_fichero(attachment.FileName.Replace("*", "_"), 1))
 
-                    If attachment.FileName.EndsWith(".pdf") Or attachment.FileName.EndsWith(".dat") Or attachment.FileName.EndsWith(".PDF") Then
+                    If attachment.FileName.EndsWith(".pdf") Or attachment.FileName.EndsWith(".dat") Or attachment.FileName.EndsWith(".PDF") Or attachment.FileName.EndsWith(".zip") Then
 
                         Dim lonitud_ruta = ruta_previsualizar_importados.Length
                         Dim longitud_fichero = from_limpio_.Length
@@ -975,26 +980,26 @@ Public Class Mail_Files
                                     Size = zip.Read(Buffer, 0, Buffer.Length)
                                     If Size <= 0 Then Exit Do
                                     archivo.Write(Buffer, 0, Size)
-                                    hash_file_zip = f.CreateMD5Sum(Me.ruta_previsualizar & name)
-                                    System.IO.File.Delete(Me.ruta_previsualizar & name)
-
-                                    If Not f.existe_lanrato(hash_file_zip) Then
-                                        archivo_completo.Write(Buffer, 0, Size)
-                                        Dim dt_files_zip As New DataTable
-
-                                        dt_files_zip.Columns.Add("hash_file")
-                                        dt_files_zip.Columns.Add("id_list_uid")
-                                        dt_files_zip.Columns.Add("nombre_file")
-                                        dt_files_zip.Columns.Add("e_crear")
-                                        dt_files_zip.Columns.Add("f_crear")
-
-                                        dt_files_zip.Rows.Add(hash_file_zip, id_list_uid, name, _auth_id, Now)
-                                        Dim id_insert_zipfile = f.insert_tabla(dt_files_zip, "lanrato_uids_email_hash_files")
-                                    End If
-
+                                    archivo_completo.Write(Buffer, 0, Size)
                                 Loop
                                 archivo.Close()
                                 archivo_completo.Close()
+                                ' The whole entry is hashed once it is written and closed.
+                                hash_file_zip = f.CreateMD5Sum(Me.ruta_previsualizar & name)
+                                System.IO.File.Delete(Me.ruta_previsualizar & name)
+
+                                If Not f.existe_lanrato(hash_file_zip) Then
+                                    Dim dt_files_zip As New DataTable
+
+                                    dt_files_zip.Columns.Add("hash_file")
+                                    dt_files_zip.Columns.Add("id_list_uid")
+                                    dt_files_zip.Columns.Add("nombre_file")
+                                    dt_files_zip.Columns.Add("e_crear")
+                                    dt_files_zip.Columns.Add("f_crear")
+
+                                    dt_files_zip.Rows.Add(hash_file_zip, id_list_uid, name, _auth_id, Now)
+                                    Dim id_insert_zipfile = f.insert_tabla(dt_files_zip, "lanrato_uids_email_hash_files")
+                                End If
                             Loop
                             zip.Close()
 
@@ -1022,6 +1027,7 @@ Public Class Mail_Files
 
         For r As Int32 = 0 To (lista_uids_importables_seleccion_no.Count - 1)
             If Not lista_uids_no_importados.Contains(lista_uids_importables_seleccion_no(r)) Then
+                _Message = Nothing
 
                 For i As Int32 = 0 To (collect_uids.Count - 1)
                     If lista_uids_importables_seleccion_no(r) = collect_uids(i) Then
@@ -1032,6 +1038,7 @@ Public Class Mail_Files
                         Exit For
                     End If
                 Next
+                If _Message Is Nothing Then Continue For
 
                 Dim from_ As String = _Message.Headers.From.ToString
                 Dim from_limpio As String = f.normalizar_nombre_fichero(f.from_limpio(from_), 0)

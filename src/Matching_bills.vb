@@ -680,6 +680,8 @@ Public Class Matching_bills
     End Function
 
     Private Sub llamar_datos_proveedor_desde_dtg(ByVal sender As DataGridView, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
+        ' A double-click on a column header has no row.
+        If e.RowIndex < 0 Then Exit Sub
         ''----------------------------------------''
         '----- crear una instancia de la clase ----'
         ''----------------------------------------''
@@ -874,6 +876,8 @@ Public Class Matching_bills
     ''' match the invoice query.
     ''' </summary>
     Private Sub seleccionar_factura_lanrato(ByVal sender As DataGridView, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
+        ' A double-click on a column header has no row.
+        If e.RowIndex < 0 Then Exit Sub
         ''----------------------------------------''
         '----- crear una instancia de la clase ----'
         ''----------------------------------------''
@@ -941,6 +945,8 @@ Public Class Matching_bills
     ''' tlp_pedidos_albaranes_sage, which holds the buttons' group box.
     ''' </summary>
     Private Sub seleccionar_pedidos_albaranes_sage(ByVal sender As DataGridView, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
+        ' A double-click on a column header has no row.
+        If e.RowIndex < 0 Then Exit Sub
         ''----------------------------------------''
         '----- crear una instancia de la clase ----'
         ''----------------------------------------''
@@ -1881,10 +1887,9 @@ Public Class Matching_bills
                     End If
 
 
-                    ' AppendText adds to an existing file, so id_doc_.QDOC must not exist
-                    ' beforehand. The text is written as UTF-8 whatever the encoding of the
-                    ' original.
-                    Dim escritor As System.IO.StreamWriter = System.IO.File.AppendText(direc_historico & nombre_fichero_)
+                    ' CreateText replaces a temporary id_doc_.QDOC left from an earlier run. The
+                    ' text is written as UTF-8 whatever the encoding of the original.
+                    Dim escritor As System.IO.StreamWriter = System.IO.File.CreateText(direc_historico & nombre_fichero_)
                     escritor.Write(contenido_archivo)
                     escritor.Flush()
                     escritor.Close()
@@ -1896,6 +1901,7 @@ Public Class Matching_bills
 
                 End If
             Catch ex As Exception
+                cadena_respuesta = "error_" & ex.Message & " - " & cadena_respuesta
             End Try
 
 
@@ -1969,7 +1975,7 @@ Public Class Matching_bills
                     contenido_archivo = contenido_archivo & linea & vbCr
                 Next
 
-                Dim escritor As System.IO.StreamWriter = System.IO.File.AppendText(direc_orig & nombre_fichero_)
+                Dim escritor As System.IO.StreamWriter = System.IO.File.CreateText(direc_orig & nombre_fichero_)
                 escritor.Write(contenido_archivo)
                 escritor.Flush()
                 escritor.Close()
@@ -2044,6 +2050,7 @@ Public Class Matching_bills
 
         Dim lista_qrys As List(Of String) = New List(Of String)()
         Dim dt As New DataTable
+        Dim errores As String = ""
 
         For i As Integer = 0 To lista_excel.Count - 1
 
@@ -2106,7 +2113,7 @@ Public Class Matching_bills
                                 Next
                             End If
 
-                            Dim escritor As System.IO.StreamWriter = System.IO.File.AppendText(direc_historico & nombre_fichero_)
+                            Dim escritor As System.IO.StreamWriter = System.IO.File.CreateText(direc_historico & nombre_fichero_)
                             escritor.Write(contenido_archivo)
                             escritor.Flush()
                             escritor.Close()
@@ -2115,6 +2122,7 @@ Public Class Matching_bills
                             My.Computer.FileSystem.RenameFile(direc_historico & nombre_fichero_, nombre_fichero)
                         End If
                     Catch ex As Exception
+                        errores = "error_" & ex.Message & " - " & errores
                     End Try
 
                 Next
@@ -2169,6 +2177,7 @@ Public Class Matching_bills
 
 
                 modelo_consultas.insert_tabla(dt_, "lanrato_matching_bills_updates_ejecutados")
+                If respuesta_query = 0 Then errores = "error_" & consulta.ToString & " - " & errores
             Next
 
 
@@ -2177,9 +2186,8 @@ Public Class Matching_bills
 
         Next
 
-        ' Shown whatever the statements returned. Failures are visible only in
-        ' lanrato_matching_bills_updates_ejecutados.
-        MsgBox("Proceso terminado correctamente")
+        ' A statement or document edit that failed is listed instead of the success message.
+        MsgBox(If(errores.Length = 0, "Proceso terminado correctamente", errores))
 
     End Sub
 
@@ -2359,8 +2367,8 @@ Public Class Matching_bills
                     ' Drops the last two characters of the company name before building the
                     ' concept, e.g. "ABCDEF" becomes "ABCD". tb_razon_social is filled by a
                     ' double-click in the supplier grid. The button path in
-                    ' llamar_datos_proveedor_desde_button leaves it as it was.
-                    concepto_factura_busqueda = concepto_factura_busqueda.Substring(0, concepto_factura_busqueda.Length - 2)
+                    ' llamar_datos_proveedor_desde_button leaves it as it was, possibly empty.
+                    concepto_factura_busqueda = concepto_factura_busqueda.Substring(0, Math.Max(concepto_factura_busqueda.Length - 2, 0))
                     Exit For
                 End If
             Next
@@ -2493,7 +2501,7 @@ Public Class Matching_bills
                     contenido_archivo = contenido_archivo & linea & vbCr
                 Next
 
-                Dim escritor As System.IO.StreamWriter = System.IO.File.AppendText(direc_orig & nombre_fichero_)
+                Dim escritor As System.IO.StreamWriter = System.IO.File.CreateText(direc_orig & nombre_fichero_)
                 escritor.Write(contenido_archivo)
                 escritor.Flush()
                 escritor.Close()

@@ -47,10 +47,11 @@ Public Class Panel_Inicio
 
                 Dim permiso = "acceso_bralaTro"
                 ' Entry requires the "acceso_bralaTro" slug. Without it, the message loop
-                ' on this thread is ended.
+                ' on this thread is ended and no session is recorded.
                 If Not permisos.Contains(permiso) Then
                     MsgBox("No tiene acceso a BralaTro")
                     Application.ExitThread()
+                    Return
                 End If
 
 

@@ -320,6 +320,7 @@ AND NumEfectoAgrupacion_ IN ( SELECT NumEfectoAgrupacion_ FROM `mu" &
             Exit For
         Next
         gb_pagares.Controls.Remove(dtg_pagare)
+        dtg_pagare.Dispose()
         dtg_pagare = _funciones.crear_dtg("dtg_pagares")
         gb_pagares.Controls.Add(dtg_pagare)
 
@@ -509,7 +510,7 @@ AND NumEfectoAgrupacion_ IN ( SELECT NumEfectoAgrupacion_ FROM `mu" &
         Next
         For i As Integer = 0 To dtg_prov.RowCount - 1
             If CType(dtg_prov.Rows(i).Cells("enviar"), DataGridViewCheckBoxCell).Value = True Then
-                Dim mail_importar As String = InputBox("Introduce los correos que deseas guardar en la base de datos.", "Modificar E-mail de respuesta", dtg_prov.Rows(i).Cells("e_mail").Value)
+                Dim mail_importar As String = InputBox("Introduce los correos que deseas guardar en la base de datos.", "Modificar E-mail de respuesta", dtg_prov.Rows(i).Cells("e_mail").Value.ToString)
                 'InputBox:funcionalidades
                 'Si das a cancelar no cambia el mail
                 'Si no pones nada pone mensaje de error
@@ -518,12 +519,20 @@ AND NumEfectoAgrupacion_ IN ( SELECT NumEfectoAgrupacion_ FROM `mu" &
                     MsgBox("No hay datos que modificar")
                     Exit Sub
                 End If
-                Dim id_proveedor As Integer = CType(dtg_prov.Rows(i).Cells("id_proveedor").Value, Integer)
                 Dim dt_proveedor_cambio As New DataTable
                 dt_proveedor_cambio.Columns.Add("e_mail")
                 dt_proveedor_cambio.Columns.Add("e_crear")
                 dt_proveedor_cambio.Columns.Add("f_crear")
                 dt_proveedor_cambio.Rows.Add(mail_importar, _auth_id, Now)
+                ' A supplier of the ERP with no local row gets one, with its cif.
+                If IsDBNull(dtg_prov.Rows(i).Cells("id_proveedor").Value) Then
+                    dt_proveedor_cambio.Columns.Add("cif")
+                    dt_proveedor_cambio.Rows(0)("cif") = dtg_prov.Rows(i).Cells("cif").Value
+                    _funciones.insert_tabla(dt_proveedor_cambio, "lanrato_proveedores")
+                    MsgBox("Se ha modificado el correo")
+                    Exit For
+                End If
+                Dim id_proveedor As Integer = CType(dtg_prov.Rows(i).Cells("id_proveedor").Value, Integer)
                 id_proveedor = _funciones.update_insert_select_tabla(dt_proveedor_cambio, "lanrato_proveedores", "id_proveedor", id_proveedor)
                 MsgBox("Se ha modificado el correo")
                 Exit For
@@ -562,6 +571,8 @@ AND NumEfectoAgrupacion_ IN ( SELECT NumEfectoAgrupacion_ FROM `mu" &
     Public Sub Remesa_proveedor_seleccionado(sender As DataGridView, e As DataGridViewCellEventArgs)
         Dim _funciones As New Funciones(_permisos, _auth_id)
         Dim dtg_1 As New DataGridView
+        ' A double-click on a column header has no row.
+        If e.RowIndex < 0 Then Exit Sub
 
         Dim cif As String = sender.Rows(e.RowIndex).Cells("cif").Value
         listar_pagares(cif)
@@ -598,6 +609,7 @@ AND NumEfectoAgrupacion_ IN ( SELECT NumEfectoAgrupacion_ FROM `mu" &
         ' and were sent to, whatever the send result.
         Dim envios As Integer = dtg_.RowCount
         Dim confirmacion As Integer = 0
+        Dim fallidos As Integer = 0
 
         Dim valor_inicial As String = ""
         Dim pt As Integer = 0
@@ -700,10 +712,11 @@ AND NumEfectoAgrupacion_ IN ( SELECT NumEfectoAgrupacion_ FROM `mu" &
                 dt_registro_correo.Rows.Add(asunto, texto, email_proveedor, "contabilidad.proveedores@empresa.example", "", resultado, _auth_id, Now)
                 _funciones.insert_tabla(dt_registro_correo, "lanrato_respuesta_email")
                 confirmacion += 1
+                If resultado <> 1 Then fallidos += 1
             End If
 
         Next
-        If resultado = 1 Then
+        If resultado = 1 And fallidos = 0 Then
             MsgBox("Se han enviado correctamente " & confirmacion & " email, de un total de " & envios & " marcados para enviar. Proceso terminado")
         Else
             MsgBox("Se ha producido un error al enviar alguno de los correos indicados. Proceso terminado")
@@ -748,8 +761,8 @@ AND NumEfectoAgrupacion_ IN ( SELECT NumEfectoAgrupacion_ FROM `mu" &
             rb_verif = rb
             If rb_verif.Checked = True Then
                 pt = rb_verif.Tag
+                Exit For
             End If
-            Exit For
         Next
         If pt = 0 Then
             Dim tb_num_pagare_inicial As New TextBox

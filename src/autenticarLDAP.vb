@@ -26,9 +26,9 @@ Public Class autenticarLDAP
         If email.Contains("@") Then
             Dim email_separado As String() = Split(email, "@")
             Dim dominio_separado As String() = Split(email_separado(1), ".")
-            base = "dc=" & dominio_separado(0) & ",dc=" & dominio_separado(1)
+            base = "dc=" & Join(dominio_separado, ",dc=")
             cn = email_separado(0)
-            domain = dominio_separado(0) & "." & dominio_separado(1)
+            domain = email_separado(1)
         Else
             cn = email
             domain = "empresa.example"
@@ -41,7 +41,8 @@ Public Class autenticarLDAP
         If String.IsNullOrWhiteSpace(serverBase) Then serverBase = "LDAPS://"
         If Not serverBase.EndsWith("://") Then serverBase = serverBase.TrimEnd("/"c) & "://"
 
-        Dim identifierUser As String() = {ldapUser, upnUser, samAccountUser}
+        ' An empty password would be an unauthenticated bind, which some directories accept: no attempt is made.
+        Dim identifierUser As String() = If(String.IsNullOrEmpty(contrasena), {}, {ldapUser, upnUser, samAccountUser})
         Dim server As String = dominio
         Dim port As Integer = LDAPS_PORT
         ' Accepts "host:port". A non-numeric port keeps 636.
@@ -105,9 +106,8 @@ Public Class autenticarLDAP
 
                 ' Recuperar el ID_empleado si usan su cuenta de correo solvirel
                 If Not cnx.isOpen Then cnx.abrirConexion()
-            ' Backslash and quote are doubled for the MySQL literal. LIKE still treats "%" and "_"
-            ' in the address as wildcards.
-            lect = cnx.consulta("SELECT cod_empleado FROM empleados WHERE email LIKE '" & (cn & "@" & domain).Replace("\", "\\").Replace("'", "''") & "'")
+            ' Backslash and quote are doubled for the MySQL literal; the address must match exactly.
+            lect = cnx.consulta("SELECT cod_empleado FROM empleados WHERE email = '" & (cn & "@" & domain).Replace("\", "\\").Replace("'", "''") & "'")
             If lect.HasRows Then
                 While lect.Read
                     ' With several rows the last non-null code wins. With none, id_empleado_auth

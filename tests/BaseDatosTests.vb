@@ -27,7 +27,18 @@ Public Class BaseDatosTests
         Assert.Equal("O'Brien \ Hijos", BD.Valor("SELECT nombre FROM lanrato_proveedores WHERE id_proveedor = @p0", id))
         Assert.IsType(Of DBNull)(BD.Valor("SELECT is_habitual FROM lanrato_proveedores WHERE id_proveedor = @p0", id))
         Assert.Equal(1001, CInt(BD.Valor("SELECT e_crear FROM lanrato_proveedores WHERE id_proveedor = @p0", id)))
-        Assert.Equal(id, New Conexion(1).ultimo_id("lanrato_proveedores"))
+    End Sub
+
+    <Fact>
+    Public Sub ultimo_id_is_the_insert_of_its_own_connection()
+        Dim cnx As New Conexion(1)
+        Dim insercion As New MySqlConnector.MySqlCommand("INSERT INTO lanrato_proveedores (cif, e_crear) VALUES (@cif, 1)", cnx.conexion)
+        insercion.Parameters.AddWithValue("@cif", cif)
+        insercion.ExecuteNonQuery()
+        ' Another client inserts before the id is read.
+        Call New Funciones(New ArrayList, "1001").insert_tabla(Proveedor("Otro SL", ""), "lanrato_proveedores")
+        Assert.Equal(CLng(BD.Valor("SELECT id_proveedor FROM lanrato_proveedores WHERE cif = @p0 AND e_crear = 1", cif)), cnx.ultimo_id("lanrato_proveedores"))
+        cnx.cerrarConexion()
     End Sub
 
     <Fact>

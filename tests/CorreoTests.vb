@@ -119,6 +119,24 @@ Public Class CorreoTests
     End Sub
 
     <Fact>
+    Public Sub download_extracts_the_files_of_a_zip_attachment()
+        Dim zip As New MemoryStream
+        Using archivo As New ICSharpCode.SharpZipLib.Zip.ZipOutputStream(zip) With {.IsStreamOwner = False}
+            archivo.PutNextEntry(New ICSharpCode.SharpZipLib.Zip.ZipEntry("dentro.pdf"))
+            archivo.Write(pdf, 0, pdf.Length)
+        End Using
+        buzon.Entregar(remitente, Tuple.Create("facturas.zip", zip.ToArray()))
+        Dialogos.Probar(
+            Sub(d)
+                Dim ventana = Principal()
+                Descargar(ventana, d)
+                Dim nombre = "From (" & remitente & ")_dentro.pdf"
+                Assert.Equal(pdf, File.ReadAllBytes("/srv/bralatro/facturas/" & Now.Year & "/" & nombre))
+                Assert.Equal(nombre, BD.Valor("SELECT nombre_file FROM lanrato_uids_email_hash_files WHERE hash_file = @p0", Md5(pdf)))
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub search_finds_by_sender_file_and_document_and_changes_the_sender_of_the_selection()
         buzon.Entregar(remitente, Tuple.Create("factura.pdf", pdf))
         Dialogos.Probar(
@@ -232,6 +250,8 @@ Public Class CorreoTests
                 Sage.Valor("INSERT INTO [CuentaCliente_19593].[dbo].[GENERAL_INDEX] ([ID_GENERAL_INDEX], [ID_DOC], [ACCOUNTING$ACCOUNTINGSTATUS]) VALUES (9001, 'DOC9001', 'Processing')")
                 Directory.CreateDirectory("/srv/bralatro/historicos/DOC9001")
                 File.WriteAllText("/srv/bralatro/historicos/DOC9001/DOC9001.QDOC", "<Document><State01>No contabilizado</State01><Varchar04P></Varchar04P><AccountingStatus>Processing</AccountingStatus></Document>" & vbCr)
+                ' A temporary copy left by an earlier run that failed before its rename.
+                File.WriteAllText("/srv/bralatro/historicos/DOC9001/DOC9001_.QDOC", "<Document></Document>" & vbCr)
                 d.Respuesta = DialogResult.Yes
                 ventana.bt_general_index.PerformClick()
                 ventana.tb_from.Text = remitente
@@ -245,6 +265,7 @@ Public Class CorreoTests
                 correo.cb_asunto.SelectedValue = 1
                 Assert.Equal("Devolución factura factura - prueba", correo.tb_asunto.Text)
                 Assert.Equal("Les devolvemos la factura factura. Motivo: Falta pedido. Indiquen el número de pedido.", correo.tb_texto_por_defecto.Text)
+                correo.tb_texto_libre.Text = "Pedido de Norte & Sur <urgente>"
                 correo.tb_concopia.Text = "otra@prueba.example"
                 correo.bt_anadir_concopia.PerformClick()
                 correo.bt_enviar.PerformClick()
@@ -269,6 +290,7 @@ Public Class CorreoTests
         Dim qdoc = File.ReadAllText("/srv/bralatro/historicos/DOC9001/DOC9001.QDOC")
         Assert.Contains("<AccountingStatus>Incontabilizable</AccountingStatus>", qdoc)
         Assert.Contains("<Varchar04P>FCT. ", qdoc)
+        Assert.Contains("Pedido de Norte & Sur <urgente>", System.Xml.Linq.XDocument.Parse(qdoc).Root.Element("Varchar04P").Value)
         Assert.Equal(1L, CLng(BD.Valor("SELECT COUNT(*) FROM lanrato_matching_bills_updates_ejecutados WHERE e_crear = 1001 AND resultado = 'correcto' AND sql_ LIKE '%Incontabilizable%'")))
     End Sub
 End Class

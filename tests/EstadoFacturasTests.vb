@@ -10,7 +10,8 @@ Public Class EstadoFacturasTests
     Public Sub Dispose() Implements IDisposable.Dispose
         BD.Ejecutar("DELETE FROM lanrato_proveedores WHERE cif = @p0", cif)
         BD.Ejecutar("DELETE FROM lanrato_respuesta_email WHERE e_crear = 1001 AND asunto = 'Estado Facturas Proveedores'")
-        BD.Ejecutar("DELETE FROM cptcn_log WHERE descripcion = 'enviado = 0, facturacion@norte.example, Estado Facturas Proveedores'")
+        BD.Ejecutar("DELETE FROM cptcn_log WHERE descripcion IN ('enviado = 0, facturacion@norte.example, Estado Facturas Proveedores', 'enviado = 0, sin-arroba, Estado Facturas Proveedores')")
+        BD.Ejecutar("DELETE FROM lanrato_respuesta_email WHERE e_crear = 1001 AND para IN ('sin-arroba', 'pedidos@este.example')")
     End Sub
 
     Private Shared Function Abrir() As Estado_Facturas
@@ -120,8 +121,45 @@ Public Class EstadoFacturasTests
         Assert.Equal("contabilidad.proveedores@empresa.example", mensaje.Cc.Mailboxes.Single().Address)
         Assert.Equal("usuario.admin@solvirel-e.com", mensaje.From.Mailboxes.Single().Address)
         Assert.Equal("Estado Facturas Proveedores", mensaje.Subject)
-        Assert.Contains("<td valign=top;border:solid windowtext 1.5pt;" & vbLf & "  padding:0cm 5.4pt 0cm 5.4pt'>F-2026-001</td>", mensaje.HtmlBody.Replace(vbCrLf, vbLf))
+        Assert.DoesNotContain("No hay registros pendientes", mensaje.HtmlBody)
+        Assert.Contains("<td valign=top style='border:solid windowtext 1.5pt;" & vbLf & "  padding:0cm 5.4pt 0cm 5.4pt'>F-2026-001</td>", mensaje.HtmlBody.Replace(vbCrLf, vbLf))
         Assert.Equal(1, CInt(BD.Valor("SELECT enviado FROM lanrato_respuesta_email WHERE para = 'facturacion@norte.example' AND asunto = 'Estado Facturas Proveedores' ORDER BY f_crear DESC LIMIT 1")))
+    End Sub
+
+    <Fact>
+    Public Sub rows_picked_in_the_invoice_grid_go_only_to_their_supplier()
+        Dim enviados As New Enviados
+        Dialogos.Probar(
+            Sub(d)
+                Dim ventana = Abrir()
+                ventana.dtp_desde.Value = New Date(2026, 1, 1)
+                Marcar(ventana, "B11111111", "B33333333")
+                ventana.bt_anadir_proveedor.PerformClick()
+                Dim envio = Rejilla(ventana.gb_proveedores_envio, "dtg_proveedores_envio")
+                Pulsar(envio, "CellDoubleClick", "cif", envio.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells("cif").Value) = "B11111111").Index)
+                Rejilla(ventana.gb_estado_facturas, "dtg_estado_facturas").Rows(0).Selected = True
+                d.Entradas.Enqueue("Su factura")
+                d.Entradas.Enqueue("Consulta")
+                ventana.bt_enviar.PerformClick()
+            End Sub)
+        Dim mensajes = enviados.Nuevos()
+        Assert.Equal("Su factura", mensajes.Single(Function(m) m.To.Mailboxes.Single().Address = "facturacion@norte.example").Subject)
+        Assert.DoesNotContain("F-2026-001", mensajes.Single(Function(m) m.To.Mailboxes.Single().Address = "pedidos@este.example").HtmlBody)
+    End Sub
+
+    <Fact>
+    Public Sub a_send_that_fails_before_the_last_is_reported_as_an_error()
+        Dialogos.Probar(
+            Sub(d)
+                BD.Ejecutar("INSERT INTO lanrato_proveedores (cif, nombre, e_mail, is_habitual, e_crear, f_crear) VALUES (@p0, @p1, 'sin-arroba', 0, 1001, NOW())", cif, "PRUEBA " & cif)
+                Dim ventana = Abrir()
+                Marcar(ventana, cif)
+                ventana.bt_anadir_proveedor.PerformClick()
+                Marcar(ventana, "B11111111")
+                ventana.bt_anadir_proveedor.PerformClick()
+                ventana.bt_enviar.PerformClick()
+                Assert.Equal("Se ha producido un error al enviar alguno de los correos indicados. Proceso terminado", d.Tomar().Last())
+            End Sub)
     End Sub
 
     <Fact>

@@ -41,8 +41,15 @@ Public Class InicioTests
                 Entrar("usuario.admin", "")
                 Assert.Equal({"Error de autenticación, compruebe que todos los campos estan rellenos."}, d.Tomar())
 
+                ' An address whose domain has no dot.
+                Entrar("usuario.admin@empresa", "Admin2026!")
+                Assert.Equal("Error de autenticación, compruebe los datos.", d.Tomar().Last())
+
+                Dim sesiones = BD.Valor("SELECT COUNT(*) FROM gstpr_acceso WHERE usuario = 1002")
                 Entrar("usuario.sinacceso", "SinAcceso2026!")
                 Assert.Equal({"No tiene acceso a BralaTro"}, d.Tomar())
+                Assert.Empty(Application.OpenForms.OfType(Of Mail_Files)())
+                Assert.Equal(sesiones, BD.Valor("SELECT COUNT(*) FROM gstpr_acceso WHERE usuario = 1002"))
             End Sub)
     End Sub
 

@@ -124,6 +124,23 @@ Public Class MatchingBillsTests
     End Sub
 
     <Fact>
+    Public Sub invoice_number_edit_after_a_typed_cif_reaches_sql_server()
+        Dialogos.Probar(
+            Sub(d)
+                Dim ventana = Abrir()
+                Control(Of TextBox)(ventana, "tb_cif").Text = "B11111111"
+                Control(Of Button)(ventana, "bt_ver_datos").PerformClick()
+                Dim facturas = Rejilla(ventana, "dtg_Facturas_lanrato")
+                Pulsar(facturas, "CellDoubleClick", "Documento", Fila(facturas, "Documento", "260001"))
+                Control(Of Button)(ventana, "bt_editar_num_fatura").PerformClick()
+                Control(Of TextBox)(ventana, "tb_num_factura").Text = "F-2026-001C"
+                Control(Of Button)(ventana, "bt_guardar_num_fatura").PerformClick()
+                d.Tomar()
+            End Sub)
+        Assert.Equal("F-2026-001C", CStr(Sage.Valor("SELECT [INVOICEHEADER$INVOICENUMBER] FROM [CuentaCliente_19593].[dbo].[GENERAL_INDEX] WHERE [ID_GENERAL_INDEX] = 501")))
+    End Sub
+
+    <Fact>
     Public Sub invoice_number_and_date_edits_reach_sql_server_and_the_qdoc()
         Dialogos.Probar(
             Sub(d)

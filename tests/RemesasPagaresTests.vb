@@ -104,6 +104,29 @@ Public Class RemesasPagaresTests
     End Sub
 
     <Fact>
+    Public Sub a_supplier_with_no_local_row_gets_one_with_its_new_email()
+        BD.Ejecutar("UPDATE lanrato_proveedores SET cif = 'X22222222' WHERE id_proveedor = 2")
+        Try
+            Dialogos.Probar(
+                Sub(d)
+                    Dim ventana = Abrir()
+                    Elegir(ventana, 0, 5001)
+                    ventana.bt_proveedores_pagares.PerformClick()
+                    For Each fila As DataGridViewRow In Rejilla(ventana.gb_proveedores, "dtg_proveedores").Rows
+                        fila.Cells("enviar").Value = CStr(fila.Cells("cif").Value) = "B22222222"
+                    Next
+                    d.Entradas.Enqueue("nuevo.sur@prueba.example")
+                    ventana.bt_cambiar_correo.PerformClick()
+                    Assert.Equal("Se ha modificado el correo", d.Tomar().Last())
+                End Sub)
+            Assert.Equal("nuevo.sur@prueba.example", BD.Valor("SELECT e_mail FROM lanrato_proveedores WHERE cif = 'B22222222' AND f_eliminar IS NULL"))
+        Finally
+            BD.Ejecutar("DELETE FROM lanrato_proveedores WHERE cif = 'B22222222'")
+            BD.Ejecutar("UPDATE lanrato_proveedores SET cif = 'B22222222' WHERE id_proveedor = 2")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub send_mails_each_supplier_its_pagares_and_its_confirming_with_the_bank()
         Dim enviados As New Enviados
         Dialogos.Probar(

@@ -4,6 +4,8 @@
 Namespace Microsoft.Office.Interop.Word
     Public Class ApplicationClass
         Public ReadOnly Property Documents As New Documents()
+        Public Sub Quit()
+        End Sub
     End Class
 
     Public Class Documents
