@@ -13,7 +13,7 @@ Public Class Conexion_lanrato
     Sub New()
 
         conexion = New MySqlConnector.MySqlConnection
-        conexion.ConnectionString = "server=192.168.10.20;database=CuentaCliente_19593;uid=importador;pwd=<password>;port=3306;SslMode = none;UseCompression=True;persistsecurityinfo=True"
+        conexion.ConnectionString = "server=192.168.10.20;database=CuentaCliente_19593;uid=importador;pwd=<password>;port=3306;SslMode=Required;UseCompression=True;persistsecurityinfo=True"
         conectionString = conexion.ConnectionString
         Try
             conexion.Open()

@@ -19,18 +19,21 @@ Public Class Consultas
             cnx.abrirConexion()
         End If
 
-        Dim dr As MySqlDataReader = cnx.consulta(sql)
+        Try
+            Dim dr As MySqlDataReader = cnx.consulta(sql)
 
-        While dr.Read()
-            Dim cadena As String = ""
-            cadena = dr(campo)
-            If Not lista_.Contains(cadena) Then
-                lista_.Add(cadena)
-            End If
+            While dr.Read()
+                Dim cadena As String = ""
+                cadena = dr(campo)
+                If Not lista_.Contains(cadena) Then
+                    lista_.Add(cadena)
+                End If
 
-        End While
-        dr.Close()
-        cnx.cerrarConexion()
+            End While
+            dr.Close()
+        Finally
+            cnx.cerrarConexion()
+        End Try
 
         Return lista_
     End Function

@@ -24,8 +24,11 @@ Public Class Funciones
             conect.abrirConexion()
         End If
         Dim da As MySqlDataAdapter = New MySqlDataAdapter(sql, conect.conexion)
-        da.Fill(data)
-        conect.cerrarConexion()
+        Try
+            da.Fill(data)
+        Finally
+            conect.cerrarConexion()
+        End Try
 
         Return data
     End Function
@@ -37,7 +40,12 @@ Public Class Funciones
         End If
         Dim da As MySqlDataAdapter = New MySqlDataAdapter(sql, conect.conexion)
         Dim dataR As MySqlDataReader
-        dataR = conect.consulta(sql)
+        Try
+            dataR = conect.consulta(sql)
+        Catch
+            conect.cerrarConexion()
+            Throw
+        End Try
         If dataR.HasRows = False Then
             dataR.Close()
         Else
@@ -61,7 +69,12 @@ Public Class Funciones
         sql += "; SELECT LAST_INSERT_ID()"
         Dim da As MySqlDataAdapter = New MySqlDataAdapter(sql, conect.conexion)
         Dim dataR As MySqlDataReader
-        dataR = conect.consulta(sql)
+        Try
+            dataR = conect.consulta(sql)
+        Catch
+            conect.cerrarConexion()
+            Throw
+        End Try
         Dim id As Integer
         If dataR.HasRows = False Then
             dataR.Close()
@@ -82,8 +95,11 @@ Public Class Funciones
         If conect.isOpen() = False Then
             conect.abrirConexion()
         End If
-        conect.manipuladorDatos(sql)
-        conect.cerrarConexion()
+        Try
+            conect.manipuladorDatos(sql)
+        Finally
+            conect.cerrarConexion()
+        End Try
 
         Return 1
     End Function

@@ -39,11 +39,14 @@ if ! cmp -s /etc/bralatro/localhost.crt /usr/local/share/ca-certificates/bralatr
   update-ca-certificates >/dev/null 2>&1
 fi
 
-# MariaDB: loopback only, LOAD DATA LOCAL on (MySqlBulkCopy).
+# MariaDB: loopback only, LOAD DATA LOCAL on (MySqlBulkCopy), TLS with the localhost certificate.
+install -m 600 -o mysql -g mysql /etc/bralatro/localhost.key /etc/mysql/bralatro-localhost.key
 cat > /etc/mysql/mariadb.conf.d/90-bralatro.cnf <<'CNF'
 [mysqld]
 bind-address = 127.0.0.1
 local_infile = 1
+ssl_cert = /etc/bralatro/localhost.crt
+ssl_key = /etc/mysql/bralatro-localhost.key
 CNF
 if ! mysqladmin ping --silent >/dev/null 2>&1; then
   mkdir -p /run/mysqld && chown mysql:mysql /run/mysqld

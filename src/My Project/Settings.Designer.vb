@@ -39,7 +39,7 @@ Namespace My
             End Set
         End Property
         <Global.System.Configuration.ApplicationScopedSettingAttribute(),
-         Global.System.Configuration.DefaultSettingValueAttribute("server=203.0.113.10;port=23306;database=intranet;user id=usuario_app;password=<PASSWORD>;SslMode = none;UseCompression=True;Allow User Variables=True;AllowLoadLocalInfile=True")>
+         Global.System.Configuration.DefaultSettingValueAttribute("server=203.0.113.10;port=23306;database=intranet;user id=usuario_app;password=<PASSWORD>;SslMode=Required;UseCompression=True;Allow User Variables=True;AllowLoadLocalInfile=True")>
         Public ReadOnly Property Conexion_intranet() As String
             Get
                 Return CType(Me("Conexion_intranet"), String)
@@ -47,7 +47,7 @@ Namespace My
         End Property
 
         <Global.System.Configuration.ApplicationScopedSettingAttribute(),
-         Global.System.Configuration.DefaultSettingValueAttribute("server=203.0.113.10;port=43306;database=intranet;user id=usuario_app;password=<PASSWORD>;SslMode = none;UseCompression=True;Allow User Variables=True;AllowLoadLocalInfile=True")>
+         Global.System.Configuration.DefaultSettingValueAttribute("server=203.0.113.10;port=43306;database=intranet;user id=usuario_app;password=<PASSWORD>;SslMode=Required;UseCompression=True;Allow User Variables=True;AllowLoadLocalInfile=True")>
         Public ReadOnly Property Conexion_intranet_preproduccion() As String
             Get
                 Return CType(Me("Conexion_intranet_preproduccion"), String)
