@@ -28,6 +28,13 @@ Public Class RemesasPagaresTests
         End Select
     End Sub
 
+    ''' <summary>Ticks "enviar" on the supplier of that cif only.</summary>
+    Private Shared Sub Marcar(ventana As Remesas_Pagares, cif As String)
+        For Each fila As DataGridViewRow In Rejilla(ventana.gb_proveedores, "dtg_proveedores").Rows
+            fila.Cells("enviar").Value = CStr(fila.Cells("cif").Value) = cif
+        Next
+    End Sub
+
     Private Shared Function Columna(g As DataGridView, nombre As String) As List(Of String)
         Return g.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(nombre).Value)).ToList()
     End Function
@@ -85,9 +92,7 @@ Public Class RemesasPagaresTests
                 ventana.bt_limpiar_envio_pagares.PerformClick()
                 Assert.Equal(0, Rejilla(ventana.gb_proveedores_envio, "dtg_proveedores_envio").RowCount)
 
-                For Each fila As DataGridViewRow In proveedores.Rows
-                    fila.Cells("enviar").Value = CStr(fila.Cells("cif").Value) = "B11111111"
-                Next
+                Marcar(ventana, "B11111111")
                 d.Entradas.Enqueue("nuevo.norte@prueba.example")
                 ventana.bt_cambiar_correo.PerformClick()
                 Assert.Equal({"Introduce los correos que deseas guardar en la base de datos.", "Se ha modificado el correo"}, d.Tomar())
@@ -112,9 +117,7 @@ Public Class RemesasPagaresTests
                     Dim ventana = Abrir()
                     Elegir(ventana, 0, 5001)
                     ventana.bt_proveedores_pagares.PerformClick()
-                    For Each fila As DataGridViewRow In Rejilla(ventana.gb_proveedores, "dtg_proveedores").Rows
-                        fila.Cells("enviar").Value = CStr(fila.Cells("cif").Value) = "B22222222"
-                    Next
+                    Marcar(ventana, "B22222222")
                     d.Entradas.Enqueue("nuevo.sur@prueba.example")
                     ventana.bt_cambiar_correo.PerformClick()
                     Assert.Equal("Se ha modificado el correo", d.Tomar().Last())
@@ -134,9 +137,7 @@ Public Class RemesasPagaresTests
                 Dim ventana = Abrir()
                 Elegir(ventana, 0, 5001)
                 ventana.bt_proveedores_pagares.PerformClick()
-                For Each fila As DataGridViewRow In Rejilla(ventana.gb_proveedores, "dtg_proveedores").Rows
-                    fila.Cells("enviar").Value = CStr(fila.Cells("cif").Value) = "B11111111"
-                Next
+                Marcar(ventana, "B11111111")
                 ventana.bt_anadir_proveedor.PerformClick()
                 ventana.bt_enviar.PerformClick()
                 Assert.Equal({"Se han enviado correctamente 1 email, de un total de 1 marcados para enviar. Proceso terminado"}, d.Tomar())
