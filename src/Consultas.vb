@@ -68,7 +68,6 @@ Public Class Consultas
                 cnx.abrirConexion()
             End If
 
-            Dim dataadapter As New MySqlDataAdapter(sql, cnx.conexion)
             Dim oReader As MySqlDataReader = cnx.consulta(sql)
             If oReader.HasRows = False Then
                 oReader.Close()
@@ -102,7 +101,6 @@ Public Class Consultas
             End If
             sql = sql & "; " & "SELECT LAST_INSERT_ID()"
 
-            Dim dataadapter As New MySqlDataAdapter(sql, cnx.conexion)
             Dim oReader As MySqlDataReader = cnx.consulta(sql)
             If oReader.HasRows = False Then
                 oReader.Close()

@@ -38,7 +38,6 @@ Public Class Funciones
         If conect.isOpen() = False Then
             conect.abrirConexion()
         End If
-        Dim da As MySqlDataAdapter = New MySqlDataAdapter(sql, conect.conexion)
         Dim dataR As MySqlDataReader
         Try
             dataR = conect.consulta(sql)
@@ -67,7 +66,6 @@ Public Class Funciones
             conect.abrirConexion()
         End If
         sql += "; SELECT LAST_INSERT_ID()"
-        Dim da As MySqlDataAdapter = New MySqlDataAdapter(sql, conect.conexion)
         Dim dataR As MySqlDataReader
         Try
             dataR = conect.consulta(sql)
@@ -580,9 +578,9 @@ WHERE u.f_eliminar IS NULL AND u.id_cuenta_mail_solvirel = " + CStr(id_cuenta_ma
         Dim str1 As String = "<"
         Dim str2 As String = ">"
         If from_.Contains("<") = True AndAlso from_.IndexOf(">") > from_.IndexOf("<") Then
-            Dim pozpo As Integer = from_.IndexOf(str1) + 1
-            Dim pozpo2 As Integer = from_.IndexOf(str2)
-            from_txt = from_.Substring(pozpo, pozpo2 - pozpo)
+            Dim inicio As Integer = from_.IndexOf(str1) + 1
+            Dim fin As Integer = from_.IndexOf(str2)
+            from_txt = from_.Substring(inicio, fin - inicio)
         End If
         Return from_txt
     End Function
@@ -760,9 +758,9 @@ WHERE u.f_eliminar IS NULL AND u.id_cuenta_mail_solvirel = " + CStr(id_cuenta_ma
 
             Dim htmlView As AlternateView
             If body = 1 Then
-                htmlView = comvertToHTML_firma_correo_facturacion_mas_texto(texto)
+                htmlView = convertToHTML_firma_correo_facturacion_mas_texto(texto)
             ElseIf body = 2 Then
-                htmlView = comvertToHTML_tabla_estado_facturas(texto, dt)
+                htmlView = convertToHTML_tabla_estado_facturas(texto, dt)
             End If
             email.AlternateViews.Add(htmlView)
 
@@ -770,8 +768,8 @@ WHERE u.f_eliminar IS NULL AND u.id_cuenta_mail_solvirel = " + CStr(id_cuenta_ma
             smtp.EnableSsl = True
             smtp.Send(email)
             enviado = 1
-            For Each adjuntered In email.Attachments
-                adjuntered.Dispose()
+            For Each adjunto In email.Attachments
+                adjunto.Dispose()
             Next
 
             email.Attachments.Clear()
@@ -787,10 +785,9 @@ WHERE u.f_eliminar IS NULL AND u.id_cuenta_mail_solvirel = " + CStr(id_cuenta_ma
         Return enviado
     End Function
 
-    Public Shared Function comvertToHTML_firma_correo_facturacion_mas_texto(ByVal texto As String) As AlternateView
+    Public Shared Function convertToHTML_firma_correo_facturacion_mas_texto(ByVal texto As String) As AlternateView
         Dim Img As LinkedResource = Nothing
-        Dim _Imput As String = ""
-        _Imput = "<img src='cid:IMG1'/>"
+        Dim imagen_html As String = "<img src='cid:IMG1'/>"
         Dim newByte As Byte()
         Dim newImageStream As MemoryStream
         Dim Img_ As New ImageConverter
@@ -801,7 +798,7 @@ WHERE u.f_eliminar IS NULL AND u.id_cuenta_mail_solvirel = " + CStr(id_cuenta_ma
 
         Dim cuerpo_htmlview As String = My.Resources.Facturación_Proveedores.Trim()
 
-        Dim htmlView As AlternateView = AlternateView.CreateAlternateViewFromString(cuerpo_htmlview.Replace("{{imagen}}", _Imput).Replace("{{texto}}", texto).Replace("{{tabla}}", ""), System.Text.Encoding.UTF8, "text/html")
+        Dim htmlView As AlternateView = AlternateView.CreateAlternateViewFromString(cuerpo_htmlview.Replace("{{imagen}}", imagen_html).Replace("{{texto}}", texto).Replace("{{tabla}}", ""), System.Text.Encoding.UTF8, "text/html")
 
         htmlView.LinkedResources.Add(Img)
 
@@ -809,10 +806,9 @@ WHERE u.f_eliminar IS NULL AND u.id_cuenta_mail_solvirel = " + CStr(id_cuenta_ma
         Return htmlView
 
     End Function
-    Public Shared Function comvertToHTML_tabla_estado_facturas(ByVal texto As String, dt As DataTable) As AlternateView
+    Public Shared Function convertToHTML_tabla_estado_facturas(ByVal texto As String, dt As DataTable) As AlternateView
         Dim Img As LinkedResource = Nothing
-        Dim _Imput As String = ""
-        _Imput = "<img src='cid:IMG1'/>"
+        Dim imagen_html As String = "<img src='cid:IMG1'/>"
         Dim newByte As Byte()
         Dim newImageStream As MemoryStream
         Dim Img_ As New ImageConverter
@@ -825,7 +821,7 @@ WHERE u.f_eliminar IS NULL AND u.id_cuenta_mail_solvirel = " + CStr(id_cuenta_ma
 
         Dim tabla As String = convertir_datatable_a_html(dt)
 
-        Dim htmlView As AlternateView = AlternateView.CreateAlternateViewFromString(cuerpo_htmlview.Replace("{{imagen}}", _Imput).Replace("{{texto}}", texto).Replace("{{tabla}}", tabla), System.Text.Encoding.UTF8, "text/html")
+        Dim htmlView As AlternateView = AlternateView.CreateAlternateViewFromString(cuerpo_htmlview.Replace("{{imagen}}", imagen_html).Replace("{{texto}}", texto).Replace("{{tabla}}", tabla), System.Text.Encoding.UTF8, "text/html")
 
         htmlView.LinkedResources.Add(Img)
 
