@@ -8,7 +8,7 @@ Public Class Formatos_dtg
     Dim ruta_destino_ficheros As String
     Dim ruta_ficheros_historicos As String
     Dim id_cuenta_mail_solvirel As Integer
-    Dim id_axa As Int32 = -1
+    Dim resultado_doc As Int32 = -1
     ''' <summary>
     ''' Loads the three paths configured for this mail account, using only configuration rows where
     ''' f_eliminar is NULL.
@@ -127,7 +127,6 @@ Public Class Formatos_dtg
         dgv = sender
         Try
             For Each fila As DataGridViewRow In dgv.Rows
-                Dim z = fila.Index
                 ' Only the exact text "Anulado" gets the 8-point strikeout font.
                 If Convert.ToString(fila.Cells("Anulado").Value) = "Anulado" Then
                     fila.DefaultCellStyle.Font = New Font(FontFamily.GenericSansSerif, 8, FontStyle.Strikeout)
@@ -352,7 +351,6 @@ Public Class Formatos_dtg
     ''' </summary>
     Sub dgv_seleccionar_files(sender As DataGridView, e As System.Windows.Forms.DataGridViewCellEventArgs)
         Dim funciones As New Funciones(_permisos, _auth_id)
-        Dim mail As New Mail_Files
         Dim dgv As New DataGridView
         dgv = sender
         Dim frm As New Form
@@ -495,7 +493,7 @@ Public Class Formatos_dtg
         Dim doc As New Clase_VisorPDF(_permisos, _auth_id, id_cuenta_mail_solvirel)
         Dim nombreFile As String = ""
         Dim idDoc As String = ""
-        Dim textBox As String
+        Dim ruta_fichero As String
         Dim frm As Form
         Dim visor_pdf As GroupBox
         Try
@@ -512,7 +510,7 @@ Public Class Formatos_dtg
             Return
         End Try
         ' si no se encuentra, obtener_ruta pregunta año y plan B; si sigue sin existir, avisar
-        textBox = obtener_ruta(nombreFile, idDoc)
+        ruta_fichero = obtener_ruta(nombreFile, idDoc)
         ' Gb_visor is looked up ignoring case. If it is absent, abrir_doc receives Nothing.
         frm = dgv.FindForm()
         visor_pdf = Nothing
@@ -525,16 +523,16 @@ Public Class Formatos_dtg
             Next
         End If
         Try
-            If String.IsNullOrWhiteSpace(textBox) Then
+            If String.IsNullOrWhiteSpace(ruta_fichero) Then
                 MsgBox("No hay nombre de fichero o ruta para abrir.")
                 Return
             End If
             ' The existence test is needed because obtener_ruta may return an unchecked fallback
             ' path.
-            If IO.File.Exists(textBox) Then
-                id_axa = doc.abrir_doc(textBox, visor_pdf)
+            If IO.File.Exists(ruta_fichero) Then
+                resultado_doc = doc.abrir_doc(ruta_fichero, visor_pdf)
             Else
-                MsgBox("El documento no se encuentra en la ruta indicada:" & vbCrLf & textBox)
+                MsgBox("El documento no se encuentra en la ruta indicada:" & vbCrLf & ruta_fichero)
             End If
         Catch ex As Exception
             MsgBox("Error al abrir el documento: " & ex.Message)
@@ -546,7 +544,6 @@ Public Class Formatos_dtg
     ''' </summary>
     Sub crear_dtg_checkcolum(sender As DataGridView, e As DataGridViewCellEventArgs)
         Dim funciones As New Funciones(_permisos, _auth_id)
-        Dim mail As New Mail_Files
         Dim dgv As New DataGridView
         dgv = sender
 
@@ -600,7 +597,6 @@ Public Class Formatos_dtg
     ''' </summary>
     Sub contar_seleccioados(sender As DataGridView, e As DataGridViewCellEventArgs)
         Dim funciones As New Funciones(_permisos, _auth_id)
-        Dim mail As New Mail_Files
         Dim dgv As New DataGridView
         dgv = sender
         dgv.CommitEdit(DataGridViewDataErrorContexts.Commit)
@@ -689,10 +685,8 @@ Public Class Formatos_dtg
                 txt_pendientes = CType(ctr, TextBox)
             End If
         Next
-        Dim fila As Integer
         Try
             For Each dgvr As DataGridViewRow In dgv.Rows
-                fila = dgvr.Index
                 If dgvr.IsNewRow Then Continue For
                 Dim texto_from As String = Convert.ToString(dgvr.Cells("from_limpio").Value)
                 count_emails += 1
