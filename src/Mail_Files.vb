@@ -28,7 +28,6 @@ Public Class Mail_Files
     Private Sub Mail_Files_load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         Dim f As New Funciones(Me._permisos, Me._auth_id)
-        Dim c As New Consultas(Me._permisos, Me._auth_id)
 
 
         'BLOQUEO PASSWORD
@@ -141,31 +140,31 @@ Public Class Mail_Files
                 For Each attachment As OpenPop.Mime.MessagePart In _Message.FindAllAttachments()
 
                     Dim from As String = from_
-                    Dim from_limpio_ As String = Path.GetFileName(f.normalizar_nombre_fichero(attachment.FileName.Replace("*", "_"), 1))
+                    Dim nombre_adjunto As String = Path.GetFileName(f.normalizar_nombre_fichero(attachment.FileName.Replace("*", "_"), 1))
 
                     If attachment.FileName.EndsWith(".pdf") Or attachment.FileName.EndsWith(".dat") Or attachment.FileName.EndsWith(".PDF") Or attachment.FileName.EndsWith(".zip") Then
 
                         Dim lonitud_ruta = ruta_previsualizar_importados.Length
-                        Dim longitud_fichero = from_limpio_.Length
+                        Dim longitud_fichero = nombre_adjunto.Length
                         Dim longitud_disponible As Int32 = 255 - lonitud_ruta
                         If (longitud_fichero + lonitud_ruta) > 255 Then
-                            from_limpio_ = from_limpio_.Substring(0, (longitud_disponible - 4)) & from_limpio_.Substring(longitud_fichero - 4, 4)
+                            nombre_adjunto = nombre_adjunto.Substring(0, (longitud_disponible - 4)) & nombre_adjunto.Substring(longitud_fichero - 4, 4)
                         End If
-                        System.IO.File.WriteAllBytes(Me.ruta_previsualizar & from_limpio_, attachment.Body)
+                        System.IO.File.WriteAllBytes(Me.ruta_previsualizar & nombre_adjunto, attachment.Body)
 
 
-                        hash_ = f.CreateMD5Sum(Me.ruta_previsualizar & from_limpio_)
+                        hash_ = f.CreateMD5Sum(Me.ruta_previsualizar & nombre_adjunto)
 
 
-                        If Not System.IO.File.Exists(Me.ruta_previsualizar & hash_ & "_" & from_limpio_) Then
-                            Rename(Me.ruta_previsualizar & from_limpio_, Me.ruta_previsualizar & hash_ & "_" & from_limpio_)
+                        If Not System.IO.File.Exists(Me.ruta_previsualizar & hash_ & "_" & nombre_adjunto) Then
+                            Rename(Me.ruta_previsualizar & nombre_adjunto, Me.ruta_previsualizar & hash_ & "_" & nombre_adjunto)
                         Else
-                            System.IO.File.Delete(Me.ruta_previsualizar & from_limpio_)
+                            System.IO.File.Delete(Me.ruta_previsualizar & nombre_adjunto)
                         End If
-                        from_limpio_ = hash_ & "_" & from_limpio_
+                        nombre_adjunto = hash_ & "_" & nombre_adjunto
 
                         If Not f.existe_lanrato(hash_) Then
-                            System.IO.File.WriteAllBytes(ruta_destino_ficheros & from_limpio_, attachment.Body)
+                            System.IO.File.WriteAllBytes(ruta_destino_ficheros & nombre_adjunto, attachment.Body)
 
                             Dim dt_files As New DataTable
 
@@ -175,8 +174,8 @@ Public Class Mail_Files
                             dt_files.Columns.Add("e_crear")
                             dt_files.Columns.Add("f_crear")
 
-                            dt_files.Rows.Add(hash_, id_list_uid, from_limpio_, _auth_id, Now)
-                            Dim id_insert = f.insert_tabla(dt_files, "lanrato_uids_email_hash_files")
+                            dt_files.Rows.Add(hash_, id_list_uid, nombre_adjunto, _auth_id, Now)
+                            f.insert_tabla(dt_files, "lanrato_uids_email_hash_files")
 
                             contador_descargados = contador_descargados + 1
                             hash_ = ""
@@ -184,15 +183,14 @@ Public Class Mail_Files
                         End If
 
                         If attachment.FileName.EndsWith(".zip") Then
-                            Dim tes As String = attachment.FileName
-                            Dim zip As New ICSharpCode.SharpZipLib.Zip.ZipInputStream(IO.File.OpenRead(ruta_destino_ficheros & from_limpio_))
+                            Dim zip As New ICSharpCode.SharpZipLib.Zip.ZipInputStream(IO.File.OpenRead(ruta_destino_ficheros & nombre_adjunto))
                             Dim Entry As ICSharpCode.SharpZipLib.Zip.ZipEntry
 
                             Do
                                 Entry = zip.GetNextEntry
                                 If Entry Is Nothing Then Exit Do
-                                Dim needle_ As String = "From (" & from & ")_" & Entry.Name
-                                Dim name As String = f.normalizar_nombre_fichero(Path.GetFileName(needle_), 1)
+                                Dim nombre_entrada As String = "From (" & from & ")_" & Entry.Name
+                                Dim name As String = f.normalizar_nombre_fichero(Path.GetFileName(nombre_entrada), 1)
 
                                 Dim Filename As String = ruta_destino_ficheros & name
 
@@ -232,7 +230,7 @@ Public Class Mail_Files
                                     dt_files_zip.Columns.Add("f_crear")
 
                                     dt_files_zip.Rows.Add(hash_file, id_list_uid, name, _auth_id, Now)
-                                    Dim id_insert_zipfile = f.insert_tabla(dt_files_zip, "lanrato_uids_email_hash_files")
+                                    f.insert_tabla(dt_files_zip, "lanrato_uids_email_hash_files")
                                 End If
                             Loop
                             zip.Close()
@@ -295,7 +293,6 @@ Public Class Mail_Files
         Dim f As New Funciones(Me._permisos, Me._auth_id)
 
         Dim ruta As String = "C:\Users\usuario.ejemplo\Downloads\"
-        Dim data As New List(Of Hashtable)
 
         Dim files() As String
         files = IO.Directory.GetFiles(ruta)
@@ -316,7 +313,7 @@ Public Class Mail_Files
                 dt.Columns.Add("e_crear")
                 dt.Columns.Add("f_crear")
                 dt.Rows.Add(hash_file, info.Name, _auth_id, Now)
-                Dim id = f.insert_tabla(dt, "lanrato_uids_email_hash_files")
+                f.insert_tabla(dt, "lanrato_uids_email_hash_files")
             End If
 
         Next
@@ -337,8 +334,6 @@ Public Class Mail_Files
 
         Dim last As Int32 = client.GetMessageCount
         Dim _Message As OpenPop.Mime.Message
-
-        Dim hash_file As String = ""
 
         Dim collect_uids As New List(Of String)
         collect_uids = client.GetMessageUids
@@ -383,29 +378,28 @@ Public Class Mail_Files
                         contador_adjuntos_importables = contador_adjuntos_importables + 1
                     End If
 
-                    Dim from_limpio_ As String = Path.GetFileName(f.normalizar_nombre_fichero(attachment.FileName.Replace("*", "_"), 1))
+                    Dim nombre_adjunto As String = Path.GetFileName(f.normalizar_nombre_fichero(attachment.FileName.Replace("*", "_"), 1))
 
                     Dim lonitud_ruta = ruta_previsualizar_importados.Length
-                    Dim longitud_fichero = from_limpio_.Length
+                    Dim longitud_fichero = nombre_adjunto.Length
                     Dim longitud_disponible As Int32 = 255 - lonitud_ruta
                     If (longitud_fichero + lonitud_ruta) > 255 Then
-                        from_limpio_ = from_limpio_.Substring(0, (longitud_disponible - 4)) & from_limpio_.Substring(longitud_fichero - 4, 4)
+                        nombre_adjunto = nombre_adjunto.Substring(0, (longitud_disponible - 4)) & nombre_adjunto.Substring(longitud_fichero - 4, 4)
                     End If
 
-                    If from_limpio_.EndsWith(".pdf") Or from_limpio_.EndsWith(".dat") Or from_limpio_.EndsWith(".PDF") Then
-                        System.IO.File.WriteAllBytes(Me.ruta_previsualizar & from_limpio_, attachment.Body)
+                    If nombre_adjunto.EndsWith(".pdf") Or nombre_adjunto.EndsWith(".dat") Or nombre_adjunto.EndsWith(".PDF") Then
+                        System.IO.File.WriteAllBytes(Me.ruta_previsualizar & nombre_adjunto, attachment.Body)
 
-                        hash_ = f.CreateMD5Sum(Me.ruta_previsualizar & from_limpio_)
+                        hash_ = f.CreateMD5Sum(Me.ruta_previsualizar & nombre_adjunto)
 
 
-                        If Not System.IO.File.Exists(Me.ruta_previsualizar & hash_ & "_" & from_limpio_) Then
-                            Rename(Me.ruta_previsualizar & from_limpio_, Me.ruta_previsualizar & hash_ & "_" & from_limpio_)
+                        If Not System.IO.File.Exists(Me.ruta_previsualizar & hash_ & "_" & nombre_adjunto) Then
+                            Rename(Me.ruta_previsualizar & nombre_adjunto, Me.ruta_previsualizar & hash_ & "_" & nombre_adjunto)
                         Else
-                            System.IO.File.Delete(Me.ruta_previsualizar & from_limpio_)
+                            System.IO.File.Delete(Me.ruta_previsualizar & nombre_adjunto)
                         End If
-                        from_limpio_ = hash_ & "_" & from_limpio_
-                        Dim result_lanrato As Boolean = f.existe_lanrato(hash_)
-                        dt_ficheros.Rows.Add(collect_uids(i), hash_, from_, from_limpio_)
+                        nombre_adjunto = hash_ & "_" & nombre_adjunto
+                        dt_ficheros.Rows.Add(collect_uids(i), hash_, from_, nombre_adjunto)
                         hash_ = ""
                     End If
                 Next
@@ -660,14 +654,14 @@ Public Class Mail_Files
         Dim dt_result_email As New DataTable
         Dim dt_result_file As New DataTable
 
-        Dim u As String = IIf(tb_from.TextLength > 0, tb_from.Text, "")
+        Dim from_ As String = IIf(tb_from.TextLength > 0, tb_from.Text, "")
 
-        Dim from As String = ""
         Dim f_mail As String = ""
+        Dim f_crear As String = ""
         Dim filename As String = IIf(tb_nombrefichero.TextLength > 0, tb_nombrefichero.Text, "")
         Dim acountingdocument As String = IIf(tb_acountingdocument.TextLength > 0, tb_acountingdocument.Text, "")
-        dt_result_email = f.buscar_mail(u, from, f_mail, filename, acountingdocument, "M")
-        dt_result_file = f.buscar_mail(u, from, f_mail, filename, acountingdocument, "F")
+        dt_result_email = f.buscar_mail(from_, f_mail, f_crear, filename, acountingdocument, "M")
+        dt_result_file = f.buscar_mail(from_, f_mail, f_crear, filename, acountingdocument, "F")
 
         Dim contador_correos_sin_descargar As Int32 = dt_result_email.Rows.Count
         Dim contador_ficheros_para_descargar As Int32 = dt_result_file.Rows.Count
@@ -809,8 +803,6 @@ Public Class Mail_Files
         Dim ruta_previsualizar_importados As String = Me.ruta_destino_ficheros & "_IMPORTADOS_PREVIAMENTE_" & "\"
 
 
-        Dim hash_file As String = ""
-
         Dim collect_uids As New List(Of String)
         collect_uids = client.GetMessageUids
 
@@ -904,33 +896,33 @@ Public Class Mail_Files
                 For Each attachment As OpenPop.Mime.MessagePart In _Message.FindAllAttachments()
 
                     Dim from As String = from_
-                    Dim from_limpio_ As String = Path.GetFileName(f.normalizar_nombre_fichero(attachment.FileName.Replace("*", "_"), 1))
+                    Dim nombre_adjunto As String = Path.GetFileName(f.normalizar_nombre_fichero(attachment.FileName.Replace("*", "_"), 1))
 
                     If attachment.FileName.EndsWith(".pdf") Or attachment.FileName.EndsWith(".dat") Or attachment.FileName.EndsWith(".PDF") Or attachment.FileName.EndsWith(".zip") Then
 
                         Dim lonitud_ruta = ruta_previsualizar_importados.Length
-                        Dim longitud_fichero = from_limpio_.Length
+                        Dim longitud_fichero = nombre_adjunto.Length
                         Dim longitud_disponible As Int32 = 255 - lonitud_ruta
                         If (longitud_fichero + lonitud_ruta) > 255 Then
-                            from_limpio_ = from_limpio_.Substring(0, (longitud_disponible - 4)) & from_limpio_.Substring(longitud_fichero - 4, 4)
+                            nombre_adjunto = nombre_adjunto.Substring(0, (longitud_disponible - 4)) & nombre_adjunto.Substring(longitud_fichero - 4, 4)
                         End If
 
-                        System.IO.File.WriteAllBytes(Me.ruta_previsualizar & from_limpio_, attachment.Body)
+                        System.IO.File.WriteAllBytes(Me.ruta_previsualizar & nombre_adjunto, attachment.Body)
 
 
-                        hash_ = f.CreateMD5Sum(Me.ruta_previsualizar & from_limpio_)
+                        hash_ = f.CreateMD5Sum(Me.ruta_previsualizar & nombre_adjunto)
 
 
-                        If Not System.IO.File.Exists(Me.ruta_previsualizar & hash_ & "_" & from_limpio_) Then
-                            Rename(Me.ruta_previsualizar & from_limpio_, Me.ruta_previsualizar & hash_ & "_" & from_limpio_)
+                        If Not System.IO.File.Exists(Me.ruta_previsualizar & hash_ & "_" & nombre_adjunto) Then
+                            Rename(Me.ruta_previsualizar & nombre_adjunto, Me.ruta_previsualizar & hash_ & "_" & nombre_adjunto)
                         Else
-                            System.IO.File.Delete(Me.ruta_previsualizar & from_limpio_)
+                            System.IO.File.Delete(Me.ruta_previsualizar & nombre_adjunto)
                         End If
-                        from_limpio_ = hash_ & "_" & from_limpio_
+                        nombre_adjunto = hash_ & "_" & nombre_adjunto
 
 
                         If Not f.existe_lanrato(hash_) Then
-                            System.IO.File.WriteAllBytes(ruta_destino_ficheros & from_limpio_, attachment.Body)
+                            System.IO.File.WriteAllBytes(ruta_destino_ficheros & nombre_adjunto, attachment.Body)
 
                             Dim dt_files As New DataTable
 
@@ -940,8 +932,8 @@ Public Class Mail_Files
                             dt_files.Columns.Add("e_crear")
                             dt_files.Columns.Add("f_crear")
 
-                            dt_files.Rows.Add(hash_, id_list_uid, from_limpio_, _auth_id, Now)
-                            Dim id_insert = f.insert_tabla(dt_files, "lanrato_uids_email_hash_files")
+                            dt_files.Rows.Add(hash_, id_list_uid, nombre_adjunto, _auth_id, Now)
+                            f.insert_tabla(dt_files, "lanrato_uids_email_hash_files")
 
                             contador_descargados = contador_descargados + 1
                             hash_ = ""
@@ -949,15 +941,14 @@ Public Class Mail_Files
 
                         If attachment.FileName.EndsWith(".zip") Then
 
-                            Dim tes As String = attachment.FileName
-                            Dim zip As New ICSharpCode.SharpZipLib.Zip.ZipInputStream(IO.File.OpenRead(ruta_destino_ficheros & from_limpio_))
+                            Dim zip As New ICSharpCode.SharpZipLib.Zip.ZipInputStream(IO.File.OpenRead(ruta_destino_ficheros & nombre_adjunto))
                             Dim Entry As ICSharpCode.SharpZipLib.Zip.ZipEntry
 
                             Do
                                 Entry = zip.GetNextEntry
                                 If Entry Is Nothing Then Exit Do
-                                Dim needle_ As String = "From (" & from & ")_" & Entry.Name
-                                Dim name As String = f.normalizar_nombre_fichero(Path.GetFileName(needle_), 1)
+                                Dim nombre_entrada As String = "From (" & from & ")_" & Entry.Name
+                                Dim name As String = f.normalizar_nombre_fichero(Path.GetFileName(nombre_entrada), 1)
                                 Dim Filename As String = ruta_destino_ficheros & name
                                 Dim hash_file_zip As String
 
@@ -998,7 +989,7 @@ Public Class Mail_Files
                                     dt_files_zip.Columns.Add("f_crear")
 
                                     dt_files_zip.Rows.Add(hash_file_zip, id_list_uid, name, _auth_id, Now)
-                                    Dim id_insert_zipfile = f.insert_tabla(dt_files_zip, "lanrato_uids_email_hash_files")
+                                    f.insert_tabla(dt_files_zip, "lanrato_uids_email_hash_files")
                                 End If
                             Loop
                             zip.Close()
