@@ -64,7 +64,6 @@ End Sub
             Dim id_init As Integer = nombre_file.ToString.IndexOf("_") + 1
             Dim id_end As Integer = nombre_file.ToString.IndexOf(".", nombre_file.ToString.Length - 5) - id_init
             factura = dt_factura_devuelta.Rows(0).Item("nombre_file").ToString.Substring(id_init, id_end)
-            Dim carpeta_final As String = nombre_file.ToString
             Me.Text = id_list_uid & " " & para & " " & factura
             tb_para.Text = para
             fn.cargar_combobox(cb_asunto, dt_asuntos)
@@ -73,32 +72,32 @@ End Sub
             cb_asunto.SelectedIndex = -1
             AddHandler cb_asunto.SelectedIndexChanged, AddressOf cb_asunto_SelectedIndexChanged
             list_cc.Add("contabilidad.proveedores@empresa.example")
-            Dim conta_fila As Integer = 0
-            Dim conta_columna As Integer = 1
+            Dim conta_columna As Integer = 0
+            Dim conta_fila As Integer = 1
             For Each cc In list_cc
                 Dim cc_añadido As New Label
-                cc_añadido = fn.crear_cuadro_herramienta(4, cc, cc, conta_fila & "_" & conta_columna, 1)
+                cc_añadido = fn.crear_cuadro_herramienta(4, cc, cc, conta_columna & "_" & conta_fila, 1)
                 cc_añadido.BorderStyle = BorderStyle.Fixed3D
-                Me.tlp_concopia.Controls.Add(cc_añadido, conta_fila, conta_columna)
-                If conta_fila = 2 Then
-                    conta_fila = 0
-                    conta_columna += 1
-                Else
+                Me.tlp_concopia.Controls.Add(cc_añadido, conta_columna, conta_fila)
+                If conta_columna = 2 Then
+                    conta_columna = 0
                     conta_fila += 1
+                Else
+                    conta_columna += 1
                 End If
             Next
-            conta_fila = 1
-            conta_columna = 0
+            conta_columna = 1
+            conta_fila = 0
             Dim adjunto_añadido As New Label
-            adjunto_añadido = fn.crear_cuadro_herramienta(4, nombre_file, factura, conta_fila & "_" & conta_columna, 1)
+            adjunto_añadido = fn.crear_cuadro_herramienta(4, nombre_file, factura, conta_columna & "_" & conta_fila, 1)
             adjunto_añadido.BorderStyle = BorderStyle.Fixed3D
             AddHandler adjunto_añadido.DoubleClick, AddressOf eliminar_adjunto
-            Me.tlp_adjuntar_doc.Controls.Add(adjunto_añadido, conta_fila, conta_columna)
-            If conta_fila = 3 Then
-                conta_fila = 1
-                conta_columna += 1
-            Else
+            Me.tlp_adjuntar_doc.Controls.Add(adjunto_añadido, conta_columna, conta_fila)
+            If conta_columna = 3 Then
+                conta_columna = 1
                 conta_fila += 1
+            Else
+                conta_columna += 1
             End If
         End If
 
@@ -196,21 +195,21 @@ End Sub
                 cc_email_str = cc_email_str.Substring(0, cc_email_str.Length - 1)
             End If
 
-            Dim dt_debug As New DataTable
-            dt_debug.Columns.Add("id_list_uid")
-            dt_debug.Columns.Add("id_motivo")
-            dt_debug.Columns.Add("asunto")
-            dt_debug.Columns.Add("texto")
-            dt_debug.Columns.Add("para")
-            dt_debug.Columns.Add("concopia")
-            dt_debug.Columns.Add("adjuntos")
-            dt_debug.Columns.Add("enviado")
-            dt_debug.Columns.Add("e_crear")
-            dt_debug.Columns.Add("f_crear")
+            Dim dt_respuesta_email As New DataTable
+            dt_respuesta_email.Columns.Add("id_list_uid")
+            dt_respuesta_email.Columns.Add("id_motivo")
+            dt_respuesta_email.Columns.Add("asunto")
+            dt_respuesta_email.Columns.Add("texto")
+            dt_respuesta_email.Columns.Add("para")
+            dt_respuesta_email.Columns.Add("concopia")
+            dt_respuesta_email.Columns.Add("adjuntos")
+            dt_respuesta_email.Columns.Add("enviado")
+            dt_respuesta_email.Columns.Add("e_crear")
+            dt_respuesta_email.Columns.Add("f_crear")
             Dim dt_resultado As New DataTable
             cod_result = fn.enviar(cuenta_mail, pass, asunto_email, para, list_cc, adjuntos_email, cuerpo_mensaje, dt_resultado, 1)
-            dt_debug.Rows.Add(id_list_uid, cb_asunto.SelectedValue, asunto_email, cuerpo_mensaje, para, cc_email_str, adjuntos_email_str, cod_result, _auth_id, Now())
-            fn.insert_tabla(dt_debug, "lanrato_respuesta_email")
+            dt_respuesta_email.Rows.Add(id_list_uid, cb_asunto.SelectedValue, asunto_email, cuerpo_mensaje, para, cc_email_str, adjuntos_email_str, cod_result, _auth_id, Now())
+            fn.insert_tabla(dt_respuesta_email, "lanrato_respuesta_email")
             If cod_result = 1 Then
                 guardar_en_bbdd_comunicacion_proveedores(cuerpo_mensaje)
                 MsgBox("Mensaje enviado correctamente.")
@@ -242,18 +241,18 @@ fin:
                 tlp_concopia.Controls.Remove(con)
             End If
         Next
-        Dim conta_fila As Integer = 0
-        Dim conta_columna As Integer = 1
+        Dim conta_columna As Integer = 0
+        Dim conta_fila As Integer = 1
         For Each cc In list_cc
             Dim cc_añadido As New Label
-            cc_añadido = fn.crear_cuadro_herramienta(4, cc, cc, conta_fila & "_" & conta_columna, 1)
+            cc_añadido = fn.crear_cuadro_herramienta(4, cc, cc, conta_columna & "_" & conta_fila, 1)
             cc_añadido.BorderStyle = BorderStyle.Fixed3D
-            Me.tlp_concopia.Controls.Add(cc_añadido, conta_fila, conta_columna)
-            If conta_fila = 2 Then
-                conta_fila = 0
-                conta_columna += 1
-            Else
+            Me.tlp_concopia.Controls.Add(cc_añadido, conta_columna, conta_fila)
+            If conta_columna = 2 Then
+                conta_columna = 0
                 conta_fila += 1
+            Else
+                conta_columna += 1
             End If
         Next
     End Sub
@@ -264,8 +263,8 @@ fin:
         Dim dir_adjunto As String = ""
         Dim nombre_adjunto As String = ""
         Dim hs_adjunto As New Hashtable
-        Dim conta_fila As Integer = 0
         Dim conta_columna As Integer = 0
+        Dim conta_fila As Integer = 0
         If openFileDialog1.ShowDialog() = DialogResult.OK Then
             dir_adjunto = Path.GetDirectoryName(openFileDialog1.FileName)
             nombre_adjunto = openFileDialog1.SafeFileName
@@ -275,8 +274,8 @@ fin:
             For Each con As Label In fn.ObtenerControles(Of Label)(tlp_adjuntar_doc)
                 tlp_adjuntar_doc.Controls.Remove(con)
             Next
-            conta_fila = 1
-            conta_columna = 0
+            conta_columna = 1
+            conta_fila = 0
             For Each item In list_adjuntos
                 Dim nombre_corto As String = ""
                 For Each it As DictionaryEntry In item
@@ -285,15 +284,15 @@ fin:
                     End If
                 Next
                 Dim nombre_corto_añadido As New Label
-                nombre_corto_añadido = fn.crear_cuadro_herramienta(4, nombre_corto, nombre_corto, conta_fila & "_" & conta_columna, 1)
+                nombre_corto_añadido = fn.crear_cuadro_herramienta(4, nombre_corto, nombre_corto, conta_columna & "_" & conta_fila, 1)
                 nombre_corto_añadido.BorderStyle = BorderStyle.Fixed3D
                 AddHandler nombre_corto_añadido.DoubleClick, AddressOf eliminar_adjunto
-                Me.tlp_adjuntar_doc.Controls.Add(nombre_corto_añadido, conta_fila, conta_columna)
-                If conta_fila = 3 Then
-                    conta_fila = 1
-                    conta_columna += 1
-                Else
+                Me.tlp_adjuntar_doc.Controls.Add(nombre_corto_añadido, conta_columna, conta_fila)
+                If conta_columna = 3 Then
+                    conta_columna = 1
                     conta_fila += 1
+                Else
+                    conta_columna += 1
                 End If
 
             Next
@@ -320,8 +319,8 @@ fin:
         For Each lb As Label In fn.ObtenerControles(Of Label)(tlp_adjuntar_doc)
             tlp_adjuntar_doc.Controls.Remove(lb)
         Next
-        Dim conta_fila As Integer = 1
-        Dim conta_columna As Integer = 0
+        Dim conta_columna As Integer = 1
+        Dim conta_fila As Integer = 0
         For i As Integer = list_adjuntos.Count - 1 To 0 Step -1
             Dim ht_adjunto As New Hashtable
             ht_adjunto = list_adjuntos(i)
@@ -339,15 +338,15 @@ fin:
                 End If
             Next
             Dim label_añadido As New Label
-            label_añadido = fn.crear_cuadro_herramienta(4, nombre_label, nombre_label, conta_fila & "_" & conta_columna, 1)
+            label_añadido = fn.crear_cuadro_herramienta(4, nombre_label, nombre_label, conta_columna & "_" & conta_fila, 1)
             label_añadido.BorderStyle = BorderStyle.Fixed3D
             AddHandler label_añadido.DoubleClick, AddressOf eliminar_adjunto
-            Me.tlp_adjuntar_doc.Controls.Add(label_añadido, conta_fila, conta_columna)
-            If conta_fila = 3 Then
-                conta_fila = 1
-                conta_columna += 1
-            Else
+            Me.tlp_adjuntar_doc.Controls.Add(label_añadido, conta_columna, conta_fila)
+            If conta_columna = 3 Then
+                conta_columna = 1
                 conta_fila += 1
+            Else
+                conta_columna += 1
             End If
         Next
 fin:

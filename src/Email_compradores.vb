@@ -71,7 +71,6 @@ WHERE p.NumeroPedido = '" & dt_factura_devuelta.Rows(0)("NumeroPedido").ToString
             Me.factura = dt_factura_devuelta.Rows(0)("Numero Factura").ToString
             Me.ID_GENERAL_INDEX = dt_factura_devuelta.Rows(0)("ID_GENERAL_INDEX").ToString
 
-            Dim s As String = nombre_file.ToString
             Me.Text = Me.para & " " & Me.factura
 
             Me.tb_para.Text = para
@@ -88,42 +87,42 @@ WHERE p.NumeroPedido = '" & dt_factura_devuelta.Rows(0)("NumeroPedido").ToString
             Me.list_cc.Add("copia.compras1@empresa.example")
             Me.list_cc.Add("copia.compras2@empresa.example")
 
-            Dim cont_1 As Integer = 0
-            Dim cont_2 As Integer = 1
+            Dim conta_columna As Integer = 0
+            Dim conta_fila As Integer = 1
 
             ' Copy labels fill columns 0-2 from row 1, because row 0 holds the caption, the text
             ' box and the add button. They wrap after column 2, so the 4th address goes to (0,2).
             For Each l_cc As String In list_cc
-                Dim al As New Label
-                al = f.crear_cuadro_herramienta(4, l_cc, l_cc, cont_1 & "_" & cont_2, 1)
-                al.BorderStyle = BorderStyle.Fixed3D
-                tlp_concopia.Controls.Add(al, cont_1, cont_2)
-                If cont_1 = 2 Then
-                    cont_1 = 0
-                    cont_2 = cont_2 + 1
+                Dim cc_añadido As New Label
+                cc_añadido = f.crear_cuadro_herramienta(4, l_cc, l_cc, conta_columna & "_" & conta_fila, 1)
+                cc_añadido.BorderStyle = BorderStyle.Fixed3D
+                tlp_concopia.Controls.Add(cc_añadido, conta_columna, conta_fila)
+                If conta_columna = 2 Then
+                    conta_columna = 0
+                    conta_fila = conta_fila + 1
                 Else
-                    cont_1 = cont_1 + 1
+                    conta_columna = conta_columna + 1
                 End If
             Next
 
             ' Attachment labels fill columns 1-3 from row 0, because column 0 holds the add
             ' button. They wrap after column 3, so the 4th attachment goes to (1,1).
-            cont_1 = 1
-            cont_2 = 0
+            conta_columna = 1
+            conta_fila = 0
 
-            Dim af As New Label
+            Dim adjunto_añadido As New Label
 
             ' Any later add or removal rebuilds the labels from nombre_corto, so this label then
             ' shows nombre_file instead of the invoice number.
-            af = f.crear_cuadro_herramienta(4, nombre_file, factura, cont_1 & "_" & cont_2, 1)
-            af.BorderStyle = BorderStyle.Fixed3D
-            AddHandler af.DoubleClick, AddressOf eliminar_adjunto
-            tlp_adjuntar_doc.Controls.Add(af, cont_1, cont_2)
-            If cont_1 = 3 Then
-                cont_1 = 1
-                cont_2 = cont_2 + 1
+            adjunto_añadido = f.crear_cuadro_herramienta(4, nombre_file, factura, conta_columna & "_" & conta_fila, 1)
+            adjunto_añadido.BorderStyle = BorderStyle.Fixed3D
+            AddHandler adjunto_añadido.DoubleClick, AddressOf eliminar_adjunto
+            tlp_adjuntar_doc.Controls.Add(adjunto_añadido, conta_columna, conta_fila)
+            If conta_columna = 3 Then
+                conta_columna = 1
+                conta_fila = conta_fila + 1
             Else
-                cont_1 = cont_1 + 1
+                conta_columna = conta_columna + 1
             End If
 
         End If
@@ -148,7 +147,7 @@ WHERE p.NumeroPedido = '" & dt_factura_devuelta.Rows(0)("NumeroPedido").ToString
 
             ' = nuevo nombre_file que se ha creado que contiene la sociedad de empresa + año + mes + codigo_pedido
 
-            '-----Covertisosn nombre_file en ruta_file - Uso de la tabla de formatos_dtg
+            '-----Convertimos nombre_file en ruta_file - Uso de la tabla de formatos_dtg
             Dim fo As New Formatos_dtg(_permisos, _auth_id, id_cuenta_mail_solvirel)
             Me.ruta_completa = fo.obtener_ruta(Me.nombre_file, Me.id_doc)
             '------
@@ -165,7 +164,7 @@ WHERE p.NumeroPedido = '" & dt_factura_devuelta.Rows(0)("NumeroPedido").ToString
     Private Sub cb_asunto_SelectedIndexChanged(sender As Object, e As EventArgs)
         Dim f As New Funciones(_permisos, _auth_id)
         ' SelectedValue is converted to Integer. 0 means no motive, and then nothing is filled in.
-        Dim s As Integer = cb_asunto.SelectedValue
+        Dim codigo_asunto As Integer = cb_asunto.SelectedValue
 
         Dim cod_motivo As String = ""
         Dim dt_motivos As New DataTable
@@ -173,11 +172,11 @@ WHERE p.NumeroPedido = '" & dt_factura_devuelta.Rows(0)("NumeroPedido").ToString
         ' The notice number is the count of logged, non-deleted e-mails for this document plus
         ' one. Failed sends are logged too, so they also count. With 2 earlier rows the subject
         ' ends in "3º aviso".
-        If s <> 0 Then
+        If codigo_asunto <> 0 Then
             ' asunto = Motivo Factura || código empresa || codigo factura || 1er o 2ºo 3er aviso
             Me.contar_avisos = Integer.Parse(f.consulta_string("SELECT COUNT(*) as cuenta FROM lanrato_respuesta_email as m WHERE  m.f_eliminar IS NULL AND m.documento = '" & Me.ACCOUNTING_DOCUMENTREFNUMBER.Replace("'", "''") & "' LIMIT 1", "cuenta")) + 1
 
-            dt_motivos = f.consulta_datatable("SELECT m.* FROM lanrato_motivos_respuesta_email as m WHERE  m.f_eliminar IS NULL AND m.tipo_correo = 'comprador' and m.id_motivo = " & s & " LIMIT 1")
+            dt_motivos = f.consulta_datatable("SELECT m.* FROM lanrato_motivos_respuesta_email as m WHERE  m.f_eliminar IS NULL AND m.tipo_correo = 'comprador' and m.id_motivo = " & codigo_asunto & " LIMIT 1")
 
             For Each Row As Object In dt_motivos.Rows
                 cod_motivo = Row("cod_motivo")
@@ -217,18 +216,18 @@ WHERE p.NumeroPedido = '" & dt_factura_devuelta.Rows(0)("NumeroPedido").ToString
 
             ' The text is split on CR only, and each piece is prefixed with "<br> ". "a" CRLF "b"
             ' becomes "<br> a<br> " LF "b"; the leftover LF is whitespace in HTML.
-            Dim cc As Integer = Me.tb_texto_por_defecto.Text.Split(vbCr).Count
+            Dim num_rows_por_defecto As Integer = Me.tb_texto_por_defecto.Text.Split(vbCr).Count
             Dim texto_parte_1 As String = ""
 
-            For s As Integer = 0 To cc - 1
+            For s As Integer = 0 To num_rows_por_defecto - 1
                 texto_parte_1 = texto_parte_1 & "<br> " & Me.tb_texto_por_defecto.Text.Split(vbCr)(s)
             Next
 
-            Dim cc_1 As Integer = Me.tb_texto_libre.Text.Split(vbCr).Count
+            Dim num_rows_libre As Integer = Me.tb_texto_libre.Text.Split(vbCr).Count
 
             Dim texto_parte_2 As String = ""
 
-            For s As Integer = 0 To cc_1 - 1
+            For s As Integer = 0 To num_rows_libre - 1
                 texto_parte_2 = texto_parte_2 & "<br> " & Me.tb_texto_libre.Text.Split(vbCr)(s)
             Next
 
@@ -340,19 +339,19 @@ l_cancelar:
             End If
         Next
 
-        Dim cont_1 As Integer = 0
-        Dim cont_2 As Integer = 1
+        Dim conta_columna As Integer = 0
+        Dim conta_fila As Integer = 1
 
         For Each l_cc As String In list_cc
-            Dim al As New Label
-            al = f.crear_cuadro_herramienta(4, l_cc, l_cc, cont_1 & "_" & cont_2, 1)
-            al.BorderStyle = BorderStyle.Fixed3D
-            tlp_concopia.Controls.Add(al, cont_1, cont_2)
-            If cont_1 = 2 Then
-                cont_1 = 0
-                cont_2 = cont_2 + 1
+            Dim cc_añadido As New Label
+            cc_añadido = f.crear_cuadro_herramienta(4, l_cc, l_cc, conta_columna & "_" & conta_fila, 1)
+            cc_añadido.BorderStyle = BorderStyle.Fixed3D
+            tlp_concopia.Controls.Add(cc_añadido, conta_columna, conta_fila)
+            If conta_columna = 2 Then
+                conta_columna = 0
+                conta_fila = conta_fila + 1
             Else
-                cont_1 = cont_1 + 1
+                conta_columna = conta_columna + 1
             End If
         Next
     End Sub
@@ -379,12 +378,12 @@ l_cancelar:
                 tlp_adjuntar_doc.Controls.Remove(etiqueta)
             Next
 
-            Dim cont_1 As Integer = 1
-            Dim cont_2 As Integer = 0
+            Dim conta_columna As Integer = 1
+            Dim conta_fila As Integer = 0
 
-            For Each control As Hashtable In Me.list_adjuntos
+            For Each adjunto As Hashtable In Me.list_adjuntos
                 Dim adj As String = ""
-                Dim HashtableEnumerator As IDictionaryEnumerator = control.GetEnumerator()
+                Dim HashtableEnumerator As IDictionaryEnumerator = adjunto.GetEnumerator()
                 While HashtableEnumerator.MoveNext()
                     Dim en As DictionaryEntry = HashtableEnumerator.Current()
                     If en.Key = "nombre_corto" Then
@@ -392,15 +391,15 @@ l_cancelar:
                     End If
                 End While
                 Dim etiqueta As New Label
-                etiqueta = f.crear_cuadro_herramienta(4, adj, adj, cont_1 & "_" & cont_2, 1)
+                etiqueta = f.crear_cuadro_herramienta(4, adj, adj, conta_columna & "_" & conta_fila, 1)
                 etiqueta.BorderStyle = BorderStyle.Fixed3D
                 AddHandler etiqueta.DoubleClick, AddressOf eliminar_adjunto
-                tlp_adjuntar_doc.Controls.Add(etiqueta, cont_1, cont_2)
-                If cont_1 = 3 Then
-                    cont_1 = 1
-                    cont_2 = cont_2 + 1
+                tlp_adjuntar_doc.Controls.Add(etiqueta, conta_columna, conta_fila)
+                If conta_columna = 3 Then
+                    conta_columna = 1
+                    conta_fila = conta_fila + 1
                 Else
-                    cont_1 = cont_1 + 1
+                    conta_columna = conta_columna + 1
                 End If
             Next
         End If
@@ -418,8 +417,8 @@ l_cancelar:
         Dim a_buscar As String = etiqueta.Name
 
         Dim encontrado As Boolean = False
-        For Each control As Hashtable In Me.list_adjuntos
-            Dim HashtableEnumerator As IDictionaryEnumerator = control.GetEnumerator()
+        For Each adjunto As Hashtable In Me.list_adjuntos
+            Dim HashtableEnumerator As IDictionaryEnumerator = adjunto.GetEnumerator()
             While HashtableEnumerator.MoveNext()
                 Dim en As DictionaryEntry = HashtableEnumerator.Current()
                 If en.Key = "nombre_corto" Then
@@ -438,8 +437,8 @@ l_cancelar:
             tlp_adjuntar_doc.Controls.Remove(etiqueta_1)
             'CONTINUAMOS
         Next
-        Dim cont_1 As Integer = 1
-        Dim cont_2 As Integer = 0
+        Dim conta_columna As Integer = 1
+        Dim conta_fila As Integer = 0
 
         ' The loop runs backwards so that removing an entry does not shift entries not yet
         ' visited.
@@ -450,9 +449,8 @@ l_cancelar:
         Next
 
         If list_adjuntos.Count <> 0 Then
-            For Each control As Hashtable In Me.list_adjuntos
-                Dim nom_label As String = ""
-                Dim HashtableEnumerator As IDictionaryEnumerator = control.GetEnumerator()
+            For Each adjunto As Hashtable In Me.list_adjuntos
+                Dim HashtableEnumerator As IDictionaryEnumerator = adjunto.GetEnumerator()
                 While HashtableEnumerator.MoveNext()
                     Dim en As DictionaryEntry = HashtableEnumerator.Current()
                     If en.Key = "nombre_corto" Then
@@ -461,15 +459,15 @@ l_cancelar:
                 End While
                 ' a_buscar is reused here as the current label text; the search value is no longer
                 ' needed.
-                etiqueta = CType(f.crear_cuadro_herramienta(4, a_buscar, a_buscar, cont_1 & "_" & cont_2, 1), Label)
+                etiqueta = CType(f.crear_cuadro_herramienta(4, a_buscar, a_buscar, conta_columna & "_" & conta_fila, 1), Label)
                 etiqueta.BorderStyle = BorderStyle.Fixed3D
                 AddHandler etiqueta.DoubleClick, AddressOf eliminar_adjunto
-                tlp_adjuntar_doc.Controls.Add(etiqueta, cont_1, cont_2)
-                If cont_1 = 3 Then
-                    cont_1 = 1
-                    cont_2 = cont_2 + 1
+                tlp_adjuntar_doc.Controls.Add(etiqueta, conta_columna, conta_fila)
+                If conta_columna = 3 Then
+                    conta_columna = 1
+                    conta_fila = conta_fila + 1
                 Else
-                    cont_1 = cont_1 + 1
+                    conta_columna = conta_columna + 1
                 End If
             Next
         End If
@@ -482,8 +480,7 @@ l_cancelar:
     ''' </summary>
     Private Sub guardar_en_bbdd_comunicacion_compradores()
         Dim c As New Consultas(_permisos, _auth_id)
-        Dim matching_bills As String = ""
-        Dim f As New Funciones(_permisos, _auth_id)
+        Dim texto_aviso As String = ""
 
         Dim identificativo As String = ""
 
@@ -499,7 +496,7 @@ l_cancelar:
 
         ' The note is the prefix, "Email a", the part of para before "@", "el", and the time as
         ' dd/MM/yyyy HH:mm.
-        matching_bills = identificativo & "Email a " & Me.para.ToString.Split("@")(0) & " el " & Now.ToString("dd/MM/yyyy HH:mm")
+        texto_aviso = identificativo & "Email a " & Me.para.ToString.Split("@")(0) & " el " & Now.ToString("dd/MM/yyyy HH:mm")
 
         Dim list_sql_matching As New List(Of String)
         Dim dt_matching_bills As New DataTable
@@ -507,7 +504,7 @@ l_cancelar:
         dt_matching_bills = c.consulta_datatable(1, "SELECT m.consulta_sql FROM lanrato_matching_bills_configuracion as m WHERE m.f_eliminar IS NULL AND m.id_matching = 11;")
         For Each row As Object In dt_matching_bills.Rows
             ' @texto gets its single quotes doubled because it lands inside an SQL string literal.
-            Dim sql As String = row("consulta_sql").ToString.Replace("@texto", matching_bills.Replace("'", "''")).Replace("@id_general_index", ID_GENERAL_INDEX)
+            Dim sql As String = row("consulta_sql").ToString.Replace("@texto", texto_aviso.Replace("'", "''")).Replace("@id_general_index", ID_GENERAL_INDEX)
             list_sql_matching.Add(sql)
         Next
         Dim errores As String = ""
@@ -533,23 +530,23 @@ l_cancelar:
             ' Files live in ruta_ficheros_historicos\<id_doc>\<id_doc>.QDOC. When id_doc is
             ' "NULL", that is the folder name used.
             Dim ruta As String = row("ruta_ficheros_historicos") & Me.id_doc & "\"
-            Dim id_file As String = Me.id_doc & ".QDOC"
-            Dim id_file_1 As String = Me.id_doc & "_.QDOC"
+            Dim nombre_fichero As String = Me.id_doc & ".QDOC"
+            Dim nombre_fichero_temp As String = Me.id_doc & "_.QDOC"
             ' This is the empty start+end tag pair. If it is found, the note is written between
             ' the tags.
             Dim valor_inicio_fin As String = row("valor_inicio_fichero_qdoc") & row("valor_fin_fichero_qdoc")
-            Dim remplazar_por As String = row("valor_inicio_fichero_qdoc") & row("campo_origen_programa").ToString.Replace("@casar_proyecto", matching_bills) & row("valor_fin_fichero_qdoc")
+            Dim remplazar_por As String = row("valor_inicio_fichero_qdoc") & row("campo_origen_programa").ToString.Replace("@casar_proyecto", texto_aviso) & row("valor_fin_fichero_qdoc")
             Try
-                If File.Exists(ruta & id_file) Then
+                If File.Exists(ruta & nombre_fichero) Then
                     'Si existe
-                    Dim lines As String() = System.IO.File.ReadAllLines(ruta & id_file)
+                    Dim lines As String() = System.IO.File.ReadAllLines(ruta & nombre_fichero)
                     Dim file_nuevo As String = ""
-                    Dim no_hay_datos_libres As Boolean = False
+                    Dim reemplazada As Boolean = False
 
                     For Each Linea As String In lines
                         If Linea.ToString.Contains(valor_inicio_fin) Then
                             Linea = Linea.Replace(valor_inicio_fin, remplazar_por)
-                            no_hay_datos_libres = True
+                            reemplazada = True
                         End If
                         ' ReadAllLines drops the original line endings, so the rewritten file uses
                         ' CR alone between lines.
@@ -559,28 +556,28 @@ l_cancelar:
                     ' Without an empty pair, the note block is inserted after the "No
                     ' contabilizado" state tag. If that tag is missing too, the file is rewritten
                     ' with the same content.
-                    If no_hay_datos_libres = False Then
+                    If reemplazada = False Then
                         file_nuevo = ""
                         For Each Linea As String In lines
-                            If Linea.ToString.Contains("<State01>No contabilizado</State01>") And remplazar_por.Contains(matching_bills) Then
+                            If Linea.ToString.Contains("<State01>No contabilizado</State01>") And remplazar_por.Contains(texto_aviso) Then
                                 Linea = Linea.Replace("<State01>No contabilizado</State01>", "<State01>No contabilizado</State01><Varchar01P></Varchar01P>" & remplazar_por & "<Varchar03P></Varchar03P><Varchar04P></Varchar04P><Varchar06P></Varchar06P><State01P></State01P><State02P></State02P><Date01P></Date01P>")
-                                no_hay_datos_libres = True
+                                reemplazada = True
                             End If
                             file_nuevo = file_nuevo & Linea & vbCr
                         Next
                     End If
 
                     'Vamos a sobreescribir el fichero con valor añadido
-                    Dim SW As StreamWriter = System.IO.File.CreateText(ruta & id_file_1)
+                    Dim SW As StreamWriter = System.IO.File.CreateText(ruta & nombre_fichero_temp)
                     SW.Write(file_nuevo)
                     SW.Flush()
                     SW.Close()
 
                     'Eliminamos el fichero sin valor añadido
-                    My.Computer.FileSystem.DeleteFile(ruta & id_file)
+                    My.Computer.FileSystem.DeleteFile(ruta & nombre_fichero)
 
                     'Renombramos el fichero con valor añadido
-                    My.Computer.FileSystem.RenameFile(ruta & id_file_1, id_file)
+                    My.Computer.FileSystem.RenameFile(ruta & nombre_fichero_temp, nombre_fichero)
                 End If
             Catch ex As Exception
                 errores = "error_" & ex.Message & " - " & errores
