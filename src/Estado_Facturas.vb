@@ -42,11 +42,11 @@ Public Class Estado_Facturas
     ''' "1" means the full list is shown and "0" means only regular suppliers. It is a String
     ''' compared with the numbers 1 and 0.
     ''' </summary>
-    Dim h As String
+    Dim ver_todos As String
 
     Private Sub Estado_Facturas_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' Matches the full list loaded just below.
-        h = 1
+        ver_todos = 1
         Call listar_proveedores("")
     End Sub
 #End Region
@@ -171,18 +171,18 @@ Public Class Estado_Facturas
     Private Sub bt_solo_habituales_Click(sender As Object, e As EventArgs) Handles bt_solo_habituales.Click
         Dim bt_cambiartexto As New Button
         bt_cambiartexto = sender
-        If h = 1 Then
+        If ver_todos = 1 Then
             Call listar_proveedores_habituales("")
-            h = 0
+            ver_todos = 0
             bt_cambiartexto.Text = "Ver Todos"
         Else
             Call listar_proveedores("")
-            h = 1
+            ver_todos = 1
             bt_cambiartexto.Text = "Ver Solo Habituales"
         End If
 
-        ' Clearing a non-empty box raises TextChanged, which lists again using the h just set, so
-        ' h has to change before this line.
+        ' Clearing a non-empty box raises TextChanged, which lists again using the ver_todos just
+        ' set, so ver_todos has to change before this line.
         tb_buscar.ResetText()
 
     End Sub
@@ -190,13 +190,11 @@ Public Class Estado_Facturas
     ''' Every keystroke re-queries and rebuilds the supplier grid, so ticks in "enviar" are lost.
     ''' </summary>
     Private Sub tb_buscar_TextChanged(sender As Object, e As EventArgs) Handles tb_buscar.TextChanged
-        Dim Consultas As New Consultas(_permisos, _auth_id)
-        Dim Funciones As New Funciones(_permisos, _auth_id)
         Dim txt_buscar As New TextBox
         txt_buscar = sender
         Dim txt As String = txt_buscar.Text()
 
-        If h = 1 Then
+        If ver_todos = 1 Then
             Call listar_proveedores(txt)
         Else
             Call listar_proveedores_habituales(txt)
@@ -210,7 +208,6 @@ Public Class Estado_Facturas
     ''' an unticked box is clicked, so 3 are counted and 4 is shown.
     ''' </summary>
     Sub dgv_contar_seleccionados(ByVal sender As DataGridView, ByVal e As DataGridViewCellEventArgs)
-        Dim Funciones As New Funciones(_permisos, _auth_id)
         Dim dgv_data As New DataGridView
         dgv_data = sender
         Dim selected As Integer = 0
@@ -365,19 +362,19 @@ Public Class Estado_Facturas
                 For col As Integer = 0 To dt_enviados.Columns.Count - 1
                     nueva_row(col) = dtg_recorrer.Rows(x).Cells(col).Value
                 Next
-                ' nuevo_ becomes True when the id is already in the send list, including rows
+                ' existe becomes True when the id is already in the send list, including rows
                 ' added earlier in this same loop, so a supplier is never listed twice.
-                Dim nuevo_ As Boolean = False
+                Dim existe As Boolean = False
                 For Each row As DataRow In dt_enviados.Rows
                     ' Column 0 of nueva_row is id_proveedor because dt_enviados copies the
                     ' supplier grid's column order.
                     If row.Item("id_proveedor") = nueva_row(0) Then
 
-                        nuevo_ = True
+                        existe = True
                         Exit For
                     End If
                 Next
-                If Not nuevo_ = True Then
+                If Not existe = True Then
 
                     dt_enviados.Rows.Add(nueva_row)
 
@@ -611,12 +608,12 @@ LEFT JOIN ce ON ce.cruzar=gi.cruzar ORDER BY ref ASC;"
     ''' </summary>
     Sub dgv_consulta_facturas(ByVal sender As DataGridView, ByVal e As DataGridViewCellEventArgs)
         Dim Funciones As New Funciones(_permisos, _auth_id)
-        Dim dtg_estado_facturas As New DataGridView
-        dtg_estado_facturas = sender
+        Dim dtg_envio As New DataGridView
+        dtg_envio = sender
         ' A double-click on a column header has no row.
         If e.RowIndex < 0 Then Exit Sub
-        Dim cif As String = dtg_estado_facturas.Rows(e.RowIndex).Cells("cif").Value
-        Dim proveedor As String = dtg_estado_facturas.Rows(e.RowIndex).Cells("nombre").Value
+        Dim cif As String = dtg_envio.Rows(e.RowIndex).Cells("cif").Value
+        Dim proveedor As String = dtg_envio.Rows(e.RowIndex).Cells("nombre").Value
         Dim desde As String = dtp_desde.Value.ToString("yyyy-MM-dd")
         Dim dt As New DataTable
         Dim consulta As String = consulta_factura(cif, desde)
