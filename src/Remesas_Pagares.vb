@@ -61,7 +61,6 @@ Public Class Remesas_Pagares
     End Sub
 
     Private Sub bt_filtro_pagares_sage_Click(sender As Object, e As EventArgs) Handles bt_filtro_pagares_sage.Click
-        Dim _Formato_dtg As New Formatos_dtg(_permisos, _auth_id, id_cuenta_mail_solvirel)
         Dim proveedor As String = ""
         ' An empty supplier means no CIF filter, so every supplier's items are listed.
         listar_pagares(proveedor)
@@ -72,7 +71,6 @@ Public Class Remesas_Pagares
     End Sub
     Private Sub bt_proveedores_pagares_Click(sender As Object, e As EventArgs) Handles bt_proveedores_pagares.Click
 
-        Dim _consultas As New Consultas(_permisos, _auth_id)
         Dim _funciones As New Funciones(_permisos, _auth_id)
         Dim dtg_prov As New DataGridView
         For Each dtg_ As DataGridView In _funciones.ObtenerControles(Of DataGridView)(gb_proveedores)
@@ -271,7 +269,6 @@ AND NumEfectoAgrupacion_ IN ( SELECT NumEfectoAgrupacion_ FROM `mu" &
     ''' </summary>
     Public Sub listar_pagares(proveedor As String)
 
-        Dim _consultas As New Consultas(_permisos, _auth_id)
         Dim _funciones As New Funciones(_permisos, _auth_id)
         Dim valor_inicial As String = ""
         Dim pt As Integer = 0
@@ -360,8 +357,8 @@ AND NumEfectoAgrupacion_ IN ( SELECT NumEfectoAgrupacion_ FROM `mu" &
         Next
 
         Dim dtg_env As New DataGridView
-        For Each dtg_evn_ As DataGridView In _funciones.ObtenerControles(Of DataGridView)(gb_proveedores_envio)
-            dtg_env = dtg_evn_
+        For Each dtg_env_ As DataGridView In _funciones.ObtenerControles(Of DataGridView)(gb_proveedores_envio)
+            dtg_env = dtg_env_
             For Each filas As DataGridViewRow In dtg_env.Rows
                 Dim nueva_fila As DataRow
                 nueva_fila = dt_envios.NewRow
@@ -423,8 +420,8 @@ AND NumEfectoAgrupacion_ IN ( SELECT NumEfectoAgrupacion_ FROM `mu" &
         Dim _funciones As New Funciones(_permisos, _auth_id)
 
         Dim dtg_env As New DataGridView
-        For Each dtg_evn_ As DataGridView In _funciones.ObtenerControles(Of DataGridView)(gb_proveedores_envio)
-            dtg_env = dtg_evn_
+        For Each dtg_env_ As DataGridView In _funciones.ObtenerControles(Of DataGridView)(gb_proveedores_envio)
+            dtg_env = dtg_env_
             Exit For
         Next
 
@@ -569,8 +566,6 @@ AND NumEfectoAgrupacion_ IN ( SELECT NumEfectoAgrupacion_ FROM `mu" &
     ''' show at the moment of the double-click.
     ''' </summary>
     Public Sub Remesa_proveedor_seleccionado(sender As DataGridView, e As DataGridViewCellEventArgs)
-        Dim _funciones As New Funciones(_permisos, _auth_id)
-        Dim dtg_1 As New DataGridView
         ' A double-click on a column header has no row.
         If e.RowIndex < 0 Then Exit Sub
 
