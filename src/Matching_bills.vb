@@ -148,7 +148,6 @@ Public Class Matching_bills
     ''' </summary>
     Public Function llenar_tlp_funcional(ByVal tlp As TableLayoutPanel) As Boolean
 
-        Dim mod_consultas As New Consultas(_permisos, _auth_id)
         Dim mod_funciones As New Funciones(_permisos, _auth_id)
         Dim respuesta As Boolean = True
 
@@ -281,7 +280,6 @@ Public Class Matching_bills
     ''' </summary>
     Public Function llenar_tlp_Facturas_lanrato(ByVal tlp As TableLayoutPanel) As Boolean
 
-        Dim mod_consultas As New Consultas(_permisos, _auth_id)
         Dim mod_funciones As New Funciones(_permisos, _auth_id)
         Dim respuesta As Boolean = True
 
@@ -404,7 +402,6 @@ Public Class Matching_bills
     ''' </summary>
     Public Function llenar_tlp_pedidos_albaranes_sage(ByVal tlp As TableLayoutPanel) As Boolean
 
-        Dim mod_consultas As New Consultas(_permisos, _auth_id)
         Dim mod_funciones As New Funciones(_permisos, _auth_id)
         Dim respuesta As Boolean = True
 
@@ -685,7 +682,6 @@ Public Class Matching_bills
         ''----------------------------------------''
         '----- crear una instancia de la clase ----'
         ''----------------------------------------''
-        Dim modelo_consultas As New Consultas(_permisos, _auth_id)
         Dim mod_funciones As New Funciones(_permisos, _auth_id)
 
         Dim dtg As New DataGridView
@@ -715,7 +711,6 @@ Public Class Matching_bills
         ''----------------------------------------''
         '----- crear una instancia de la clase ----'
         ''----------------------------------------''
-        Dim modelo_consultas As New Consultas(_permisos, _auth_id)
         Dim mod_funciones As New Funciones(_permisos, _auth_id)
 
 
@@ -750,7 +745,6 @@ Public Class Matching_bills
         ''----------------------------------------''
         '----- crear una instancia de la clase ----'
         ''----------------------------------------''
-        Dim modelo_consultas As New Consultas(_permisos, _auth_id)
         Dim mod_funciones As New Funciones(_permisos, _auth_id)
 
         Dim nud_ano As New NumericUpDown
@@ -769,8 +763,6 @@ Public Class Matching_bills
                 Exit For
             End If
         Next
-
-        Dim rb_encontrate = New RadioButton
 
         ' rb_desde starts checked and both radios share one container, so one of them is always
         ' checked.
@@ -881,7 +873,6 @@ Public Class Matching_bills
         ''----------------------------------------''
         '----- crear una instancia de la clase ----'
         ''----------------------------------------''
-        Dim modelo_consultas As New Consultas(_permisos, _auth_id)
         Dim mod_funciones As New Funciones(_permisos, _auth_id)
 
         Dim dtg As New DataGridView
@@ -950,15 +941,11 @@ Public Class Matching_bills
         ''----------------------------------------''
         '----- crear una instancia de la clase ----'
         ''----------------------------------------''
-        Dim modelo_consultas As New Consultas(_permisos, _auth_id)
         Dim mod_funciones As New Funciones(_permisos, _auth_id)
 
         Dim dtg As New DataGridView
         dtg = sender
         Dim indice_fila_selecc As Integer = e.RowIndex
-
-        Dim bt_añadir_linea As New Button
-        Dim bt_quitar_linea As New Button
 
         For Each objcontrol As Control In mod_funciones.ObtenerControles(Of Button)(dtg.Parent)
             If objcontrol.Name = "bt_añadir_linea" Then
@@ -983,7 +970,6 @@ Public Class Matching_bills
         ''----------------------------------------''
         '----- crear una instancia de la clase ----'
         ''----------------------------------------''
-        Dim modelo_consultas As New Consultas(_permisos, _auth_id)
         Dim mod_funciones As New Funciones(_permisos, _auth_id)
         Dim bt_mas_linea As New Button
 
@@ -1226,7 +1212,6 @@ Public Class Matching_bills
         Dim bt As New Button
         bt = sender
 
-        Dim tb As New TextBox
         For Each objcontrol As Control In mod_funciones.ObtenerControles(Of TextBox)(bt.Parent)
             If objcontrol.Name = "tb_buscar_pedidos_albaranes_sage" Then
                 objcontrol.ResetText()
@@ -1244,7 +1229,6 @@ Public Class Matching_bills
         ''----------------------------------------''
         Dim mod_funciones As New Funciones(_permisos, _auth_id)
 
-        Dim tb As New TextBox
         For Each objcontrol As Control In mod_funciones.ObtenerControles(Of TextBox)(Me)
             If objcontrol.Name = "tb_buscar_pedidos_albaranes_sage" Then
                 objcontrol.ResetText()
@@ -1305,8 +1289,6 @@ Public Class Matching_bills
         '----- crear una instancia de la clase ----'
         ''----------------------------------------''
         Dim mod_funciones As New Funciones(_permisos, _auth_id)
-        Dim caller = New TextBox()
-        caller = sender
         Dim tb_base_imponible As New TextBox
         Dim tb_imp_pedido_selecc As New TextBox
         Dim tb_Pendiente_casar As New TextBox
@@ -1340,7 +1322,6 @@ Public Class Matching_bills
         ''----------------------------------------''
         '----- crear una instancia de la clase ----'
         ''----------------------------------------''
-        Dim mod_funciones As New Funciones(_permisos, _auth_id)
         Dim boton As New Button
         boton = sender
 
@@ -1367,7 +1348,6 @@ Public Class Matching_bills
         Dim count_palabras As Integer = tb.Text.ToString.Split(New Char() {" "c}).Count
         Dim filtro As String = ""
         Dim filtro1 As String = ""
-        Dim filtro2 As String = ""
 
         Dim str_palabra As String
         Dim nombre_col As String
@@ -1453,7 +1433,6 @@ Public Class Matching_bills
         Dim count_palabras As Integer = tb.Text.ToString.Split(New Char() {" "c}).Count
         Dim filtro As String = ""
         Dim filtro1 As String = ""
-        Dim filtro2 As String = ""
 
         Dim str_palabra As String
         Dim nombre_col As String
@@ -1542,7 +1521,6 @@ Public Class Matching_bills
         ''----------------------------------------''
         '----- crear una instancia de la clase ----'
         ''----------------------------------------''
-        Dim modelo_consultas As New Consultas(_permisos, _auth_id)
         Dim mod_funciones As New Funciones(_permisos, _auth_id)
 
         If gb.Controls.Count > 0 Then
@@ -1575,9 +1553,9 @@ Public Class Matching_bills
         If gb.Controls.Count > 0 Then
             For Each objcontrol As Control In mod_funciones.ObtenerControles(Of DataGridView)(gb)
                 If objcontrol.Name = "dtg_albaranes" Or objcontrol.Name = "dtg_casar_pedidos" Then
-                    Dim caja_de_texto As New DataGridView
-                    caja_de_texto = objcontrol
-                    caja_de_texto.DataSource = Nothing
+                    Dim dtg As New DataGridView
+                    dtg = objcontrol
+                    dtg.DataSource = Nothing
                 End If
             Next
             respuesta = True
@@ -1719,17 +1697,6 @@ Public Class Matching_bills
 
         Dim rb_selecc_albaran = tlp_pedidos_albaran.Controls.OfType(Of RadioButton)().FirstOrDefault(Function(r) r.Checked)
         Dim filtro_pedidos_albaran As Integer = CInt(rb_selecc_albaran.Tag)
-
-        ''----------------------------------------''
-        '----- crear instancia de los controles ----'
-        ''----------------------------------------''
-        Dim id_doc As New TextBox
-        Dim documento As New TextBox
-        Dim id_general_index As New TextBox
-        Dim casar_proyecto As New TextBox
-        Dim casar_pedido As New TextBox
-        '----------------------------------------'
-
 
         Dim id_doc_texto As String = Nothing
         Dim documento_texto As String = Nothing
@@ -1925,7 +1892,6 @@ Public Class Matching_bills
         '----- crear una instancia de la clase ----'
         ''----------------------------------------''
         Dim modelo_consultas As New Consultas(_permisos, _auth_id)
-        Dim modelo_funciones As New Funciones(_permisos, _auth_id)
 
         '''' DEBUG
 
@@ -2195,7 +2161,6 @@ Public Class Matching_bills
         ''----------------------------------------''
         '----- crear una instancia de la clase ----'
         ''----------------------------------------''
-        Dim modelo_consultas As New Consultas(_permisos, _auth_id)
         Dim modelo_funciones As New Funciones(_permisos, _auth_id)
 
         Dim tb_num_factura As New TextBox
@@ -2225,7 +2190,6 @@ Public Class Matching_bills
         ''----------------------------------------''
         '----- crear una instancia de la clase ----'
         ''----------------------------------------''
-        Dim modelo_consultas As New Consultas(_permisos, _auth_id)
         Dim modelo_funciones As New Funciones(_permisos, _auth_id)
 
         Dim dtp_fecha_factura As New DateTimePicker
@@ -2270,25 +2234,12 @@ Public Class Matching_bills
         '----- crear instancia de los controles ----'
         ''----------------------------------------''
         Dim id_doc As String = Nothing
-        Dim documento As String = Nothing
-        Dim num_factura As String = Nothing
         Dim id_general_index As String = Nothing
-        Dim id_casar_proyecto As String = Nothing
-        Dim id_casar_pedido As String = Nothing
         Dim id_casar_fecha_factura As String = Nothing
-        Dim id_casar_hora_factura As String = Nothing
         '----------------------------------------'
         Dim lista_qrys As List(Of String) = New List(Of String)()
-        Dim dt As New DataTable
-        dt = modelo_consultas.consulta_datatable(1, "SELECT * FROM lanrato_temporal_ixteria WHERE f_eliminar IS NULL")
-        Dim btn_ As New Button
         Dim txt_ As New TextBox
         Dim date_time_picker_ As New DateTimePicker
-
-        '----------------------------------------'
-        Dim casar_proyecto As New TextBox
-        Dim casar_pedido As New TextBox
-        '----------------------------------------'
 
         For Each objcontrol As Control In modelo_funciones.ObtenerControles(Of TextBox)(Me)
             If objcontrol.Name = "tb_id_doc" Then
