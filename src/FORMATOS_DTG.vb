@@ -8,7 +8,6 @@ Public Class Formatos_dtg
     Dim ruta_destino_ficheros As String
     Dim ruta_ficheros_historicos As String
     Dim id_cuenta_mail_solvirel As Integer
-    Dim resultado_doc As Int32 = -1
     ''' <summary>
     ''' Loads the three paths configured for this mail account, using only configuration rows where
     ''' f_eliminar is NULL.
@@ -530,7 +529,7 @@ Public Class Formatos_dtg
             ' The existence test is needed because obtener_ruta may return an unchecked fallback
             ' path.
             If IO.File.Exists(ruta_fichero) Then
-                resultado_doc = doc.abrir_doc(ruta_fichero, visor_pdf)
+                doc.abrir_doc(ruta_fichero, visor_pdf)
             Else
                 MsgBox("El documento no se encuentra en la ruta indicada:" & vbCrLf & ruta_fichero)
             End If
